@@ -1,0 +1,273 @@
+Imports System.Drawing.Drawing2D
+
+Imports System.Security.Cryptography
+Imports System.Text.Json
+Imports System.Text.Json.Nodes
+Imports System.Drawing.Imaging
+Imports System.Net.Http
+Imports YoutubeExplode
+Imports YoutubeExplode.Videos
+Imports YoutubeExplode.Videos.Streams
+Imports YoutubeExplode.Converter
+Imports TagLib
+
+
+
+
+Namespace VideoDownloader
+Partial Public Class Form1
+    Inherits System.Windows.Forms.Form
+
+    ' ================== PLAYLIST ==================
+    Private Async Function PlaylistBilgisiGetir(url As String, plId As String) As Task
+        ' Clear single-video state first so that a stale manifest or URL is never used together
+        ' with this playlist.
+        playlistModu = True
+        aktifManifest = Nothing
+        aktifVideoUrl = ""
+        aktifPlaylistId = plId
+        aktifPlaylistVideolari = Nothing
+
+        lblDurum.Text = "Liste bilgileri yükleniyor..."
+        lblDurum.ForeColor = If(chkKoyuMod.Checked, Color.LightBlue, Color.Blue)
+        btnIndir.Enabled = False
+
+        Try
+            Dim yt = New YoutubeClient()
+            Dim playlist As YoutubeExplode.Playlists.Playlist = Await yt.Playlists.GetAsync(plId)
+            aktifPlaylistBaslik = playlist.Title
+
+            Dim videoListesi As New List(Of YoutubeExplode.Playlists.PlaylistVideo)()
+            Dim playlistVideolari = yt.Playlists.GetVideosAsync(plId)
+            ' The enumerator is driven by hand so that DisposeAsync always runs, even when paging
+            ' through the list fails. The error is kept and rethrown only after disposal.
+            Dim numarator = playlistVideolari.GetAsyncEnumerator()
+            Dim listeHatasi As Exception = Nothing
+            Try
+                While Await numarator.MoveNextAsync()
+                    videoListesi.Add(numarator.Current)
+                End While
+            Catch ex As Exception
+                listeHatasi = ex
+            End Try
+            Try
+                Await numarator.DisposeAsync()
+            Catch
+            End Try
+            If listeHatasi IsNot Nothing Then Throw listeHatasi
+
+            aktifPlaylistVideolari = videoListesi
+            lblVideoAdi.Text = "📋 Playlist: " & playlist.Title
+            lblYazar.Text = "Kanal: " & playlist.Author.ChannelTitle
+
+            Dim toplamSure As TimeSpan = TimeSpan.Zero
+            For Each pv As YoutubeExplode.Playlists.PlaylistVideo In aktifPlaylistVideolari
+                ' Videos without a duration are skipped, so the total is a lower bound, hence the
+                ' "~".
+                If pv.Duration.HasValue Then
+                    toplamSure += pv.Duration.Value
+                End If
+            Next
+            ' The hh field shows hours within a day only, so 25 hours prints as 01:00:00.
+            lblSure.Text = $"{aktifPlaylistVideolari.Count} video | Toplam ~{toplamSure:hh\:mm\:ss}"
+
+            lblBoyut.Text = "Tahmini Boyut: seçimle değişir"
+
+            Try
+                If aktifPlaylistVideolari.Count > 0 Then
+                    Dim ilkVideoId As VideoId = aktifPlaylistVideolari(0).Id
+                    Dim vidId As String = ilkVideoId.Value
+                    Dim thumbUrl As String = $"https://img.youtube.com/vi/{vidId}/hqdefault.jpg"
+                    Await ResmiKirpVeDoldur(thumbUrl)
+                End If
+            Catch
+                pbResim.Image = Nothing
+            End Try
+
+            Try
+                If aktifPlaylistVideolari.Count > 0 Then
+                    ' Qualities come from the first video only and are offered for the whole list.
+                    Dim manifest As StreamManifest = Await yt.Videos.Streams.GetManifestAsync(aktifPlaylistVideolari(0).Url)
+                    ' Distinct heights, highest first, e.g. 1080, 720, 720, 360 gives 1080p, 720p,
+                    ' 360p.
+                    Dim kaliteler = manifest.GetVideoStreams().Select(Function(s) s.VideoQuality.MaxHeight).Distinct().OrderByDescending(Function(h) h).ToList()
+                    Dim eskiKalite As String = If(cmbKalite.SelectedItem IsNot Nothing, cmbKalite.SelectedItem.ToString(), "")
+                    ' Items are cleared only after the manifest has loaded, so a failed fetch
+                    ' leaves the previous choices in place.
+                    cmbKalite.Items.Clear()
+
+                    For Each kaliteY As Integer In kaliteler
+                        cmbKalite.Items.Add(kaliteY & "p")
+                    Next
+                    If cmbKalite.Items.Count > 0 Then
+                        Dim eskiIndex = cmbKalite.Items.IndexOf(eskiKalite)
+                        ' Keep the user's earlier quality if it is still offered; otherwise select
+                        ' the first, highest one.
+                        cmbKalite.SelectedIndex = If(eskiIndex >= 0, eskiIndex, 0)
+                    End If
+                End If
+            Catch
+            End Try
+
+            btnIndir.Enabled = (aktifPlaylistVideolari.Count > 0)
+            ' Leave the button caption alone while a download is running.
+            If Not indirmeDevamEdiyorMu Then btnIndir.Text = "Listeyi İndir"
+            lblDurum.Text = $"Playlist hazır. {aktifPlaylistVideolari.Count} video bulundu."
+            lblDurum.ForeColor = Color.Green
+
+            If chkKes.Checked Then
+                ' The flag is raised only around this programmatic uncheck, and the UI state is
+                ' then refreshed explicitly.
+                ayarlarYukleniyor = True
+                chkKes.Checked = False
+                ayarlarYukleniyor = False
+                ArayuzDurumunuGuncelle()
+            End If
+            ' Trimming is not offered in playlist mode. The catch below re-enables it.
+            chkKes.Enabled = False
+        Catch ex As Exception
+            lblDurum.Text = "Liste hatası: " & ex.Message
+            lblDurum.ForeColor = Color.Red
+            pbResim.Image = Nothing
+            btnIndir.Enabled = False
+            ' Fall back to non-playlist mode so a half-loaded list is never downloaded.
+            playlistModu = False
+            chkKes.Enabled = True
+        End Try
+    End Function
+
+    ' ================== 1.7: YT-DLP VİDEO BİLGİSİ ==================
+    Private Async Function YtDlpVideoBilgisiGetir(url As String) As Task
+        playlistModu = False
+        aktifManifest = Nothing
+        aktifVideoUrl = ""
+        ytDlpModu = True
+        ytDlpUrl = url
+
+        ' Trimming is allowed again for a single video.
+        chkKes.Enabled = True
+        ArayuzDurumunuGuncelle()
+
+        ' The relative path resolves against the current working directory.
+        If Not IO.File.Exists("yt-dlp.exe") Then
+            lblDurum.Text = "Bu site için gerekli bileşen eksik."
+            lblDurum.ForeColor = Color.Red
+            btnIndir.Enabled = False
+            ytDlpModu = False
+            Return
+        End If
+
+        lblDurum.Text = "Video bilgileri yükleniyor (biraz sürebilir)..."
+        lblDurum.ForeColor = If(chkKoyuMod.Checked, Color.LightBlue, Color.Blue)
+        btnIndir.Enabled = False
+        pbResim.Image = Nothing
+
+        Try
+            Dim json As String = Await YtDlpJsonAl(url)
+            If String.IsNullOrEmpty(json) Then
+                lblDurum.Text = "Video bilgisi alınamadı. Bağlantıyı kontrol edin veya tekrar deneyin."
+                lblDurum.ForeColor = Color.Red
+                btnIndir.Enabled = False
+                Return
+            End If
+
+            Try
+                Using doc As JsonDocument = JsonDocument.Parse(json)
+                    Dim kok = doc.RootElement
+
+                    Dim baslik As String = OkuJsonString(kok, "title", "Başlıksız Video")
+                    Dim kanal As String = OkuJsonString(kok, "uploader", "")
+                    ' Name fallback order: uploader, then channel, then creator, then
+                    ' "Bilinmeyen".
+                    If String.IsNullOrEmpty(kanal) Then kanal = OkuJsonString(kok, "channel", "")
+                    If String.IsNullOrEmpty(kanal) Then kanal = OkuJsonString(kok, "creator", "Bilinmeyen")
+
+                    Dim toplamSaniye As Double = 0
+                    Dim durasyonEl As JsonElement
+                    durasyonEl = Nothing
+                    ' A missing or non-numeric duration leaves 0, which shows as unknown and
+                    ' leaves the end time untouched.
+                    If kok.TryGetProperty("duration", durasyonEl) AndAlso durasyonEl.ValueKind = JsonValueKind.Number Then
+                        Try
+                            toplamSaniye = durasyonEl.GetDouble()
+                        Catch
+                            'sayıya çevrilemediyse geç
+                        End Try
+                    End If
+
+                    Dim thumbUrl As String = OkuJsonString(kok, "thumbnail", "")
+
+                    ytDlpBaslik = baslik
+                    ytDlpYazar = kanal
+                    ytDlpSureSn = toplamSaniye
+                    ytDlpThumbUrl = thumbUrl
+
+                    videoToplamSaniye = toplamSaniye
+
+                    lblVideoAdi.Text = baslik
+                    lblYazar.Text = "Kaynak: " & kanal
+
+                    If toplamSaniye > 0 Then
+                        Dim sure As TimeSpan = TimeSpan.FromSeconds(toplamSaniye)
+                        ' e.g. 3725.5 seconds gives 01:02:05.
+                        lblSure.Text = "Süre: " & sure.ToString("hh\:mm\:ss")
+                        mskBitis.Text = sure.ToString("hh\:mm\:ss")
+                    Else
+                        lblSure.Text = "Süre: bilinmiyor"
+                    End If
+
+                    lblBoyut.Text = "Tahmini Boyut: önceden hesaplanamıyor"
+                End Using
+            Catch ex As Exception
+                lblDurum.Text = "Video bilgisi okunamadı: " & ex.Message
+                lblDurum.ForeColor = Color.Red
+                btnIndir.Enabled = False
+                Return
+            End Try
+
+            Dim eskiKalite As String = If(cmbKalite.SelectedItem IsNot Nothing, cmbKalite.SelectedItem.ToString(), "")
+            cmbKalite.Items.Clear()
+            cmbKalite.Items.Add("1080p")
+            cmbKalite.Items.Add("720p")
+            cmbKalite.Items.Add("480p")
+            cmbKalite.Items.Add("360p")
+            Dim eskiIndex As Integer = cmbKalite.Items.IndexOf(eskiKalite)
+            ' Sizes are not known before download, so a fixed list is offered. Index 1 (720p) is
+            ' the default when the earlier choice is absent.
+            cmbKalite.SelectedIndex = If(eskiIndex >= 0, eskiIndex, 1)
+
+            If Not String.IsNullOrEmpty(ytDlpThumbUrl) Then
+                Try
+                    Await ResmiKirpVeDoldur(ytDlpThumbUrl)
+                Catch
+                    pbResim.Image = Nothing
+                End Try
+            End If
+
+            btnIndir.Enabled = True
+            If Not indirmeDevamEdiyorMu Then btnIndir.Text = "Başlat"
+            lblDurum.Text = "Hazır."
+            lblDurum.ForeColor = Color.Green
+        Catch ex As Exception
+            lblDurum.Text = "Hata: " & ex.Message
+            lblDurum.ForeColor = Color.Red
+            pbResim.Image = Nothing
+            btnIndir.Enabled = False
+            ytDlpModu = False
+        End Try
+    End Function
+
+    Private Async Function YtDlpJsonAl(url As String) As Task(Of String)
+        ' Run on a worker thread so the UI stays responsive while yt-dlp runs.
+        Return Await Task.Run(Function()
+                                  ' Quotes become %22 so the URL cannot close its quoted argument
+                                  ' early.
+                                  Dim guvenliUrl As String = If(url, "").Replace("""", "%22")
+                                  Dim argumanlar As String = $"-j --no-warnings --extractor-args ""youtube:player-client=android,ios"" ""{guvenliUrl}"""
+                                  Dim sonuc = ProcessCalistir("yt-dlp.exe", argumanlar, klasor:="", yt:=Nothing)
+                                  Return sonuc.Item1
+                              End Function)
+    End Function
+
+End Class
+End Namespace
