@@ -1,6 +1,21 @@
 Namespace VideoDownloader
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Class Form1
     Inherits System.Windows.Forms.Form
+
+    'Form, bileşen listesini temizlemek için dispose işlemini geçersiz kılar.
+    <System.Diagnostics.DebuggerNonUserCode()>
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    Private components As System.ComponentModel.IContainer
 
     Friend WithEvents txtUrl As TextBox
     Friend WithEvents btnIndir As Button
@@ -58,5 +73,9 @@ Partial Class Form1
     Friend WithEvents chkSessiz As CheckBox
     Friend WithEvents tmrPano As Timer
     Friend WithEvents btnTemizle As Button
+    Friend WithEvents btnGecmis As Button
+    Friend WithEvents btnYerelSec As Button
+    Friend WithEvents btnYerelSrtSec As Button
+    Friend WithEvents GroupBox11 As GroupBox
 End Class
 End Namespace

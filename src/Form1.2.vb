@@ -269,5 +269,82 @@ Partial Public Class Form1
                               End Function)
     End Function
 
+    ''' <summary>
+    ''' Runs a program without a window in klasor (the working folder when empty). Item1 is its
+    ''' standard output, Item2 its error output, Item3 its exit code. yt, when given, gets every
+    ''' line of either output as it comes, so that a download can follow its progress. While a
+    ''' download runs, cancelling it stops the program and throws OperationCanceledException.
+    ''' </summary>
+    Private Function ProcessCalistir(dosya As String, argumanlar As String, klasor As String, yt As Action(Of String)) As Tuple(Of String, String, Integer)
+        Dim bilgi As New ProcessStartInfo(dosya, argumanlar) With {
+            .UseShellExecute = False, .CreateNoWindow = True, .WorkingDirectory = klasor,
+            .RedirectStandardOutput = True, .RedirectStandardError = True,
+            .StandardOutputEncoding = System.Text.Encoding.UTF8, .StandardErrorEncoding = System.Text.Encoding.UTF8}
+        Dim cikti As New System.Text.StringBuilder(), hata As New System.Text.StringBuilder()
+        Dim okuyucu = Function(hedef As System.Text.StringBuilder) New DataReceivedEventHandler(
+            Sub(s, e)
+                If e.Data Is Nothing Then Return
+                hedef.AppendLine(e.Data)
+                yt?.Invoke(e.Data)
+            End Sub)
+        Dim iptal = If(indirmeDevamEdiyorMu AndAlso iptalKumandasi IsNot Nothing, iptalKumandasi.Token, Threading.CancellationToken.None)
+        Using islem As New Process With {.StartInfo = bilgi}
+            AddHandler islem.OutputDataReceived, okuyucu(cikti)
+            AddHandler islem.ErrorDataReceived, okuyucu(hata)
+            islem.Start()
+            islem.BeginOutputReadLine()
+            islem.BeginErrorReadLine()
+            Using iptal.Register(Sub()
+                                     If Not islem.HasExited Then islem.Kill()
+                                 End Sub)
+                islem.WaitForExit()
+            End Using
+            iptal.ThrowIfCancellationRequested()
+            Return Tuple.Create(cikti.ToString(), hata.ToString(), islem.ExitCode)
+        End Using
+    End Function
+
+    ''' <summary>Reads a text property of a JSON object; a missing or non-text one gives varsayilan.</summary>
+    Private Function OkuJsonString(eleman As JsonElement, ad As String, varsayilan As String) As String
+        Dim deger As JsonElement
+        If eleman.TryGetProperty(ad, deger) AndAlso deger.ValueKind = JsonValueKind.String Then Return deger.GetString()
+        Return varsayilan
+    End Function
+
+    ''' <summary>
+    ''' Downloads the picture and crops its centre to pbResim's proportions, so that it fills the
+    ''' box without bars: a 4:3 thumbnail loses its top and bottom in a wide box.
+    ''' </summary>
+    Private Async Function ResmiKirpVeDoldur(url As String) As Task
+        Dim veri As Byte()
+        Using istemci As New HttpClient()
+            veri = Await istemci.GetByteArrayAsync(url)
+        End Using
+        Dim hedef As Size = pbResim.ClientSize
+        Dim sonuc As New Bitmap(hedef.Width, hedef.Height, PixelFormat.Format32bppArgb)
+        Using kaynak As System.Drawing.Image = System.Drawing.Image.FromStream(New IO.MemoryStream(veri)), cizim As Graphics = Graphics.FromImage(sonuc)
+            Dim olcek As Double = Math.Max(hedef.Width / kaynak.Width, hedef.Height / kaynak.Height)
+            Dim genislik As Single = CSng(hedef.Width / olcek), yukseklik As Single = CSng(hedef.Height / olcek)
+            cizim.InterpolationMode = InterpolationMode.HighQualityBicubic
+            cizim.DrawImage(kaynak, New RectangleF(0, 0, hedef.Width, hedef.Height),
+                            New RectangleF((kaynak.Width - genislik) / 2, (kaynak.Height - yukseklik) / 2, genislik, yukseklik), GraphicsUnit.Pixel)
+        End Using
+        pbResim.Image = sonuc
+    End Function
+
+    ''' <summary>Writes title, performer and the downloaded cover, as the front picture, into the MP3.</summary>
+    Private Async Function Mp3Etiketle(dosyaYolu As String, baslik As String, sanatci As String, kapakUrl As String) As Task
+        Dim kapak As Byte()
+        Using istemci As New HttpClient()
+            kapak = Await istemci.GetByteArrayAsync(kapakUrl)
+        End Using
+        Using mp3 = TagLib.File.Create(dosyaYolu)
+            mp3.Tag.Title = baslik
+            mp3.Tag.Performers = {sanatci}
+            mp3.Tag.Pictures = {New Picture(New ByteVector(kapak)) With {.Type = PictureType.FrontCover}}
+            mp3.Save()
+        End Using
+    End Function
+
 End Class
 End Namespace

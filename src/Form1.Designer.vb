@@ -90,7 +90,6 @@ Partial Class Form1
         ' txtUrl
         txtUrl.Location = New Point(12, 27)
         txtUrl.Name = "txtUrl"
-        txtUrl.PlaceholderText = "YouTube, Instagram, Twitter, TiKToK, Vimeo vb. platform bağlantıları geçerlidir."
         txtUrl.Size = New Size(641, 23)
         txtUrl.TabIndex = 0
         ' btnIndir

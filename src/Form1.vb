@@ -8,6 +8,28 @@ Namespace VideoDownloader
 Partial Public Class Form1
     Inherits Form
 
+    ' ================== DURUM ==================
+    Private aktifManifest As StreamManifest
+    Private aktifVideoUrl As String = ""
+    ' Language code of the video's own caption track; TekVideoIndir looks for it first.
+    Private bulunanDilKodu As String = ""
+    Private indirmeDevamEdiyorMu As Boolean
+    Private iptalKumandasi As Threading.CancellationTokenSource
+    Private ReadOnly kronometre As New Stopwatch()
+    Private indirilenDosyaYolu As String = ""
+    Private playlistModu As Boolean
+    Private aktifPlaylistId As String = ""
+    Private aktifPlaylistVideolari As List(Of YoutubeExplode.Playlists.PlaylistVideo)
+    Private aktifPlaylistBaslik As String = ""
+    ' Raised while the code itself changes options, so that ArayuzDurumunuGuncelle runs once after.
+    Private ayarlarYukleniyor As Boolean
+    Private ytDlpModu As Boolean
+    Private ytDlpUrl As String = ""
+    Private ytDlpBaslik As String = ""
+    Private ytDlpYazar As String = ""
+    Private ytDlpSureSn As Double
+    Private ytDlpThumbUrl As String = ""
+    Private videoToplamSaniye As Double
 
     ''' <summary>
     ''' Downloads the loaded video either as an MP4 (video plus best audio) or as a tagged MP3.
@@ -284,5 +306,157 @@ Partial Public Class Form1
             IslemiSifirla()
         End Try
     End Function
+
+    ''' <summary>
+    ''' Returns the controls to idle after a download; btnIndir's caption follows the loaded mode.
+    ''' </summary>
+    Private Sub IslemiSifirla()
+        indirmeDevamEdiyorMu = False
+        btnIndir.Text = If(playlistModu, "Listeyi İndir", If(ytDlpModu, "Başlat", "İndirme ve Altyazı İşlemlerini Başlat"))
+        btnIndir.BackColor = SystemColors.Control
+        btnIndir.ForeColor = SystemColors.ControlText
+        btnIndir.UseVisualStyleBackColor = True
+        btnTemizle.Enabled = True
+    End Sub
+
+    ''' <summary>Shows a download progress of 0 to 1 on prgIndirme and in the status.</summary>
+    Private Sub IndirmeIlerlemesiGuncelle(oran As Double)
+        Dim yuzde As Integer = CInt(Math.Max(0, Math.Min(1, oran)) * 100)
+        prgIndirme.Value = yuzde
+        lblDurum.Text = $"İndiriliyor... %{yuzde}"
+        Me.Text = $"%{yuzde} İndiriliyor..."
+    End Sub
+
+    ''' <summary>
+    ''' Rewrites the .srt with every cue moved back by kaydirma. Cues that end before zero are
+    ''' dropped, one that straddles zero starts at zero, and the rest are numbered again from 1.
+    ''' </summary>
+    Private Sub AltyaziZamanlaVeDuzelt(srtYolu As String, kaydirma As TimeSpan)
+        Dim zamanBicimi As String = "hh\:mm\:ss\,fff"
+        Dim bloklar = File.ReadAllText(srtYolu).Replace(vbCr, "").Split({vbLf & vbLf}, StringSplitOptions.RemoveEmptyEntries)
+        Dim sonuc As New System.Text.StringBuilder()
+        Dim sira As Integer = 0
+        For Each blok As String In bloklar
+            Dim satirlar = blok.Trim(CChar(vbLf)).Split(CChar(vbLf)).ToList()
+            Dim zamanSatiri As Integer = satirlar.FindIndex(Function(s) s.Contains("-->"))
+            If zamanSatiri < 0 Then Continue For
+            Dim zamanlar = satirlar(zamanSatiri).Split({"-->"}, StringSplitOptions.None).
+                Select(Function(z) TimeSpan.ParseExact(z.Trim(), zamanBicimi, Globalization.CultureInfo.InvariantCulture) - kaydirma).ToArray()
+            If zamanlar(1) <= TimeSpan.Zero Then Continue For
+            If zamanlar(0) < TimeSpan.Zero Then zamanlar(0) = TimeSpan.Zero
+            sira += 1
+            sonuc.AppendLine(sira.ToString())
+            sonuc.AppendLine(zamanlar(0).ToString(zamanBicimi) & " --> " & zamanlar(1).ToString(zamanBicimi))
+            satirlar.Skip(zamanSatiri + 1).ToList().ForEach(Sub(s) sonuc.AppendLine(s))
+            sonuc.AppendLine()
+        Next
+        File.WriteAllText(srtYolu, sonuc.ToString(), System.Text.Encoding.UTF8)
+    End Sub
+
+    ''' <summary>
+    ''' One FFmpeg run doing what the options ask: the cut between mskBasla and mskBitis (chkKes),
+    ''' mute (chkSessiz) or numSesSeviyesi percent, and the .srt burnt in with the style controls
+    ''' when chkAltyazi and chkAltyaziGom are set and the file exists. The input is seeked, so the
+    ''' output starts at zero, as the shifted .srt does.
+    ''' </summary>
+    Private Async Function FfmpegIleIsle(girdi As String, srtYolu As String, cikti As String) As Task
+        Dim argumanlar As New System.Text.StringBuilder()
+        Dim sure As Double = 0
+        If chkKes.Checked Then
+            Dim basla As TimeSpan = TimeSpan.Parse(mskBasla.Text), bitis As TimeSpan = TimeSpan.Parse(mskBitis.Text)
+            argumanlar.Append($"-ss {basla.TotalSeconds} -to {bitis.TotalSeconds} ")
+            sure = (bitis - basla).TotalSeconds
+        End If
+        argumanlar.Append($"-i ""{girdi}"" ")
+        If chkAltyazi.Checked AndAlso chkAltyaziGom.Checked AndAlso File.Exists(srtYolu) Then
+            Dim renk As Color = btnYaziRengi.BackColor
+            Dim stil As String = $"FontSize={numYaziBoyutu.Value},PrimaryColour=&H00{renk.B:X2}{renk.G:X2}{renk.R:X2},Outline={numKenarlik.Value}"
+            If chkSiyahArkaPlan.Checked Then
+                ' ASS alpha runs from 00 (opaque) to FF (clear), as numSaydamlik does.
+                Dim arkaPlan As String = $"&H{CInt(numSaydamlik.Value):X2}000000"
+                stil &= $",BorderStyle=3,OutlineColour={arkaPlan},BackColour={arkaPlan}"
+            End If
+            ' In a filter, "C:\a.srt" is written 'C\:/a.srt'.
+            Dim filtreYolu As String = srtYolu.Replace("\", "/").Replace(":", "\:")
+            argumanlar.Append($"-vf ""subtitles='{filtreYolu}':force_style='{stil}'"" ")
+        End If
+        If chkSessiz.Checked Then
+            argumanlar.Append("-an ")
+        ElseIf numSesSeviyesi.Value <> 100 Then
+            argumanlar.Append($"-af volume={(numSesSeviyesi.Value / 100).ToString(Globalization.CultureInfo.InvariantCulture)} ")
+        End If
+        argumanlar.Append($"""{cikti}""")
+        Await FfmpegCalistir(argumanlar.ToString(), sure)
+    End Function
+
+    ''' <summary>Converts a downloaded audio stream to MP3.</summary>
+    Private Async Function FfmpegSesDonustur(girdi As String, cikti As String) As Task
+        Await FfmpegCalistir($"-i ""{girdi}"" -vn -c:a libmp3lame -q:a 2 ""{cikti}""", 0)
+    End Function
+
+    ''' <summary>
+    ''' Runs ffmpeg.exe, found as yt-dlp.exe is, and shows its progress on prgAltyazi. toplamSaniye
+    ''' is the output's length; 0 takes the input's own. A failed run throws with FFmpeg's last
+    ''' lines.
+    ''' </summary>
+    Private Async Function FfmpegCalistir(argumanlar As String, toplamSaniye As Double) As Task
+        prgAltyazi.Style = ProgressBarStyle.Blocks
+        Dim ilerleme As IProgress(Of Integer) = New Progress(Of Integer)(Sub(yuzde) prgAltyazi.Value = yuzde)
+        Dim takip As Action(Of String) =
+            Sub(satir)
+                Dim eslesme = System.Text.RegularExpressions.Regex.Match(satir, "Duration: (\d+:\d+:\d+\.\d+)")
+                Dim mikroSaniye As Long
+                If toplamSaniye <= 0 AndAlso eslesme.Success Then
+                    toplamSaniye = TimeSpan.Parse(eslesme.Groups(1).Value, Globalization.CultureInfo.InvariantCulture).TotalSeconds
+                ElseIf toplamSaniye > 0 AndAlso satir.StartsWith("out_time_ms=") AndAlso Long.TryParse(satir.Substring(12), mikroSaniye) Then
+                    ilerleme.Report(CInt(Math.Max(0, Math.Min(100, mikroSaniye / 10000 / toplamSaniye))))
+                End If
+            End Sub
+        Dim sonuc = Await Task.Run(Function() ProcessCalistir("ffmpeg.exe", "-y -nostdin -nostats -progress pipe:1 " & argumanlar, "", takip))
+        If sonuc.Item3 <> 0 Then
+            Dim satirlar = sonuc.Item2.Split({vbCr, vbLf}, StringSplitOptions.RemoveEmptyEntries)
+            Throw New Exception("FFmpeg: " & String.Join(" ", satirlar.Skip(Math.Max(0, satirlar.Length - 2))))
+        End If
+        prgAltyazi.Value = 100
+    End Function
+
+    ''' <summary>
+    ''' Removes what a cancelled download left: the file, its _temp files (e.g. "Klip_temp.mp4" or
+    ''' "Şarkı_temp.webm") and its .srt.
+    ''' </summary>
+    Private Sub TemizlemeYap(dosyaYolu As String)
+        If String.IsNullOrEmpty(dosyaYolu) Then Return
+        Dim silinecekler As New List(Of String) From {dosyaYolu, Path.ChangeExtension(dosyaYolu, ".srt")}
+        Dim klasor As String = Path.GetDirectoryName(dosyaYolu)
+        If Directory.Exists(klasor) Then
+            silinecekler.AddRange(Directory.GetFiles(klasor, Path.GetFileNameWithoutExtension(dosyaYolu) & "_temp*"))
+        End If
+        For Each dosya As String In silinecekler
+            Try
+                If File.Exists(dosya) Then File.Delete(dosya)
+            Catch
+            End Try
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Makes the controls that depend on an option usable only when it applies: the trim times with
+    ''' chkKes, the volume unless muted, quality and subtitles for MP4, burning in with chkAltyazi,
+    ''' its style with chkAltyaziGom and the background opacity with chkSiyahArkaPlan.
+    ''' </summary>
+    Private Sub ArayuzDurumunuGuncelle()
+        If ayarlarYukleniyor Then Return
+        mskBasla.Enabled = chkKes.Checked
+        mskBitis.Enabled = chkKes.Checked
+        numSesSeviyesi.Enabled = Not chkSessiz.Checked
+        cmbKalite.Enabled = rbMp4.Checked
+        chkAltyazi.Enabled = rbMp4.Checked
+        chkAltyaziGom.Enabled = rbMp4.Checked AndAlso chkAltyazi.Checked
+        Dim stilAcik As Boolean = chkAltyaziGom.Enabled AndAlso chkAltyaziGom.Checked
+        For Each kontrol As Control In New Control() {numYaziBoyutu, btnYaziRengi, chkSiyahArkaPlan, numKenarlik}
+            kontrol.Enabled = stilAcik
+        Next
+        numSaydamlik.Enabled = stilAcik AndAlso chkSiyahArkaPlan.Checked
+    End Sub
 End Class
 End Namespace
