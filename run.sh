@@ -2,11 +2,13 @@
 # One entry for both programs (see README.md):
 #   ./run.sh test      installs what is missing, builds everything, runs all tests
 #   ./run.sh vb        starts the Visual Basic program (Form1)
+#   ./run.sh hotstar   starts the C# program (DownloadFromHotstar)
 set -euo pipefail
 root=$(cd "$(dirname "$0")" && pwd)
 work="$root/run"     # the programs' working folder: gecmis.txt, yt-dlp.exe, ffmpeg.exe
 vbexe="$root/src/bin/Debug/net48/App.exe"
 vbtests="$root/tests/App.Tests/bin/Debug/net48"
+csexe="$root/src/Hotstar/bin/Debug/net48/Hotstar.exe"
 
 install() {
   local need=()
@@ -39,9 +41,11 @@ case "${1:-}" in
   test)
     install
     dotnet build "$root/tests/App.Tests/App.Tests.vbproj"
+    dotnet build "$root/tests/Hotstar.Tests/Hotstar.Tests.csproj"
     tools_in "$vbtests"
     display
     dotnet test --no-build "$root/tests/App.Tests/App.Tests.vbproj"
+    dotnet test --no-build "$root/tests/Hotstar.Tests/Hotstar.Tests.csproj"
     ;;
   vb)
     install
@@ -50,5 +54,11 @@ case "${1:-}" in
     display
     cd "$work" && exec mono "$vbexe"
     ;;
-  *) echo "usage: $0 test | vb" >&2; exit 2 ;;
+  hotstar)
+    install
+    dotnet build "$root/src/Hotstar/Hotstar.csproj"
+    display
+    mkdir -p "$work" && cd "$work" && exec mono "$csexe"
+    ;;
+  *) echo "usage: $0 test | vb | hotstar" >&2; exit 2 ;;
 esac

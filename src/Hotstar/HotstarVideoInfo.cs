@@ -20,6 +20,16 @@ namespace VideoDownloader
     }
 
     /// <summary>
+    /// The payload shared by both replies: the playback address reply fills src, the details reply
+    /// fills contentInfo.
+    /// </summary>
+    public class HotstarVideoM3U8UrlObjectJson
+    {
+        public string src { get; set; }
+        public List<HotstarVideoContentInfo> contentInfo { get; set; }
+    }
+
+    /// <summary>
     /// Most fields are strings, so flags and numbers arrive as text and must be parsed by the
     /// caller.
     /// </summary>
