@@ -9,6 +9,7 @@ work="$root/run"     # the programs' working folder: gecmis.txt, yt-dlp.exe, ffm
 vbexe="$root/src/bin/Debug/net48/App.exe"
 vbtests="$root/tests/App.Tests/bin/Debug/net48"
 csexe="$root/src/Hotstar/bin/Debug/net48/Hotstar.exe"
+port=${STANDIN_PORT:-18631}
 
 install() {
   local need=()
@@ -28,6 +29,36 @@ tools_in() {
   ln -sf "$(command -v ffmpeg)" "$1/ffmpeg.exe"
 }
 
+# A local CA that Mono trusts, and the stand-in's certificate for the HTTPS hosts it answers.
+certs() {
+  local d="$work/certs"
+  [ -f "$d/standin.pem" ] && return
+  mkdir -p "$d"
+  openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj "/CN=Video downloaders stand-in CA" \
+    -addext basicConstraints=critical,CA:TRUE -addext keyUsage=critical,keyCertSign,cRLSign \
+    -keyout "$d/ca.key" -out "$d/ca.crt" 2>/dev/null
+  openssl req -newkey rsa:2048 -nodes -subj "/CN=www.youtube.com" -keyout "$d/host.key" -out "$d/host.csr" 2>/dev/null
+  printf 'subjectAltName=DNS:www.youtube.com,DNS:youtube.com,DNS:img.youtube.com\nextendedKeyUsage=serverAuth\n' >"$d/ext"
+  openssl x509 -req -in "$d/host.csr" -CA "$d/ca.crt" -CAkey "$d/ca.key" -CAcreateserial -days 825 \
+    -extfile "$d/ext" -out "$d/host.crt" 2>/dev/null
+  cat "$d/host.crt" "$d/host.key" >"$d/standin.pem"
+  cert-sync --user "$d/ca.crt" >/dev/null
+}
+
+# Starts the stand-in (stubs/standin.py) and points the programs at it.
+standins() {
+  certs
+  python3 "$root/stubs/standin.py" "$root/stubs/catalog.json" "$work/media" "$port" "$work/certs/standin.pem" \
+    >"$work/standin.log" 2>&1 &
+  local pid=$!
+  until grep -q '^ready' "$work/standin.log"; do
+    kill -0 $pid 2>/dev/null || { cat "$work/standin.log" >&2; exit 1; }
+    sleep 0.5
+  done
+  export http_proxy=http://127.0.0.1:$port https_proxy=http://127.0.0.1:$port no_proxy=127.0.0.1,localhost
+  export PATH="$root/stubs/bin:$PATH"   # explorer.exe and shutdown stand-ins come first
+}
+
 display() {
   if [ -z "${DISPLAY:-}" ]; then
     Xvfb :57 -screen 0 1280x1024x24 >/dev/null 2>&1 &
@@ -36,6 +67,7 @@ display() {
   fi
 }
 
+trap 'kill $(jobs -p) 2>/dev/null' EXIT   # the stand-in and Xvfb end with this script
 export MONO_IOMAP=all
 case "${1:-}" in
   test)
@@ -43,6 +75,8 @@ case "${1:-}" in
     dotnet build "$root/tests/App.Tests/App.Tests.vbproj"
     dotnet build "$root/tests/Hotstar.Tests/Hotstar.Tests.csproj"
     tools_in "$vbtests"
+    mkdir -p "$work"
+    standins
     display
     dotnet test --no-build "$root/tests/App.Tests/App.Tests.vbproj"
     dotnet test --no-build "$root/tests/Hotstar.Tests/Hotstar.Tests.csproj"
@@ -51,8 +85,9 @@ case "${1:-}" in
     install
     dotnet build "$root/src/App.vbproj"
     tools_in "$work"
+    standins
     display
-    cd "$work" && exec mono "$vbexe"
+    cd "$work" && mono "$vbexe"
     ;;
   hotstar)
     install
