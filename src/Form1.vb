@@ -41,17 +41,7 @@ Partial Public Class Form1
                             "Uyarı", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return
         End If
-        indirmeDevamEdiyorMu = True
-        ' A new token source is made for each run so that an earlier cancellation does not affect
-        ' this download.
-        iptalKumandasi = New Threading.CancellationTokenSource()
-
-        kronometre.Restart()
-        btnIndir.Text = "İptal Et"
-        btnIndir.BackColor = Color.IndianRed
-        btnIndir.ForeColor = Color.White
-        btnDosyaAc.Enabled = False
-        btnTemizle.Enabled = False
+        IndirmeyiBaslat()
 
 
         lblAltyaziDurum.Text = "Beklemede..."
@@ -66,41 +56,17 @@ Partial Public Class Form1
             Me.Text = "Hazırlanıyor..."
 
             Dim youtube As New YoutubeClient()
-            Dim adimDosyaAdi As String = lblVideoAdi.Text
+            Dim adimDosyaAdi As String = DosyaAdiDuzelt(lblVideoAdi.Text)
             Dim kanalAdi As String = lblYazar.Text.Replace("Kanal Adı: ", "")
-            Dim yasakliKarakterler As Char() = Path.GetInvalidFileNameChars()
-            For Each karakter As Char In yasakliKarakterler
-                adimDosyaAdi = adimDosyaAdi.Replace(karakter, "_"c)
-            Next
-
-            ' Invalid filename characters become "_" and the name is capped at 100 characters, so
-            ' "a/b" becomes "a_b".
-            If adimDosyaAdi.Length > 100 Then adimDosyaAdi = adimDosyaAdi.Substring(0, 100)
-            If chkOtoKayit.Checked Then
-                Dim indirilenler As String = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
-                Dim uzanti As String = If(rbMp4.Checked, ".mp4", ".mp3")
-                indirilenDosyaYolu = Path.Combine(indirilenler, adimDosyaAdi & uzanti)
-            Else
-                Dim kaydetPenceresi As New SaveFileDialog()
-                kaydetPenceresi.FileName = adimDosyaAdi
-
-                If rbMp4.Checked Then
-                    kaydetPenceresi.Filter = "Video File|*.mp4"
-                    kaydetPenceresi.DefaultExt = "mp4"
-                Else
-                    kaydetPenceresi.Filter = "Audio File|*.mp3"
-                    kaydetPenceresi.DefaultExt = "mp3"
-                End If
-
-                If kaydetPenceresi.ShowDialog() <> DialogResult.OK Then
-                    lblDurum.Text = "İptal edildi."
-                    IslemiSifirla()
-                    ' Exit Try skips the history entry and success messages; the state is reset
-                    ' just above.
-                    Exit Try
-                End If
-                indirilenDosyaYolu = kaydetPenceresi.FileName
+            Dim kayitYolu As String = KayitYoluSec(adimDosyaAdi)
+            If kayitYolu Is Nothing Then
+                lblDurum.Text = "İptal edildi."
+                IslemiSifirla()
+                ' Exit Try skips the history entry and success messages; the state is reset
+                ' just above.
+                Exit Try
             End If
+            indirilenDosyaYolu = kayitYolu
 
             Dim prog As New Progress(Of Double)(AddressOf IndirmeIlerlemesiGuncelle)
 
@@ -123,16 +89,7 @@ Partial Public Class Form1
                 ' handler below reports it.
                 Dim hedefSayi As Integer = CInt(secilenKaliteText.Replace("p", ""))
 
-                ' An exact height match is preferred. Otherwise the tallest stream not above the
-                ' target is used, so a 1080 target with 1440, 720 and 480 on offer picks 720.
-                Dim uyumluVideo = aktifManifest.GetVideoStreams().
-                                                FirstOrDefault(Function(v) v.VideoQuality.MaxHeight = hedefSayi)
-
-                If uyumluVideo Is Nothing Then
-                    uyumluVideo = aktifManifest.GetVideoStreams().
-                                                OrderByDescending(Function(v) v.VideoQuality.MaxHeight).
-                           FirstOrDefault(Function(v) v.VideoQuality.MaxHeight <= hedefSayi)
-                End If
+                Dim uyumluVideo = UyumluVideoBul(aktifManifest, hedefSayi)
 
                 If uyumluVideo Is Nothing Then
                     lblDurum.Text = "Seçtiğiniz kalite mevcut değil."
@@ -254,56 +211,241 @@ Partial Public Class Form1
                 End If
             End If
 
-            ' Errors while writing the history are ignored so they cannot turn a finished download
-            ' into a failure.
-            Try
-                Dim zaman As String = DateTime.Now.ToString("dd.MM.yyyy HH:mm")
-                ' Each history line has the form "dd.MM.yyyy HH:mm|name|path". The relative file
-                ' name resolves against the current working directory.
-                Dim kayit As String = $"{zaman}|{adimDosyaAdi}|{indirilenDosyaYolu}{Environment.NewLine}"
-                File.AppendAllText("gecmis.txt", kayit, System.Text.Encoding.UTF8)
-            Catch
-            End Try
-
-            kronometre.Stop()
-            prgIndirme.Value = 100
-
-            lblDurum.Text = "Tüm işlemler " & kronometre.Elapsed.TotalSeconds.ToString("0") & " saniyede tamamlandı."
-            lblDurum.ForeColor = Color.Green
-            Me.Text = "Tamamlandı."
-
-            btnDosyaAc.Enabled = True
-            btnTemizle.Enabled = True
-            IslemiSifirla()
-            If chkOtoKapat.Checked Then
-                lblDurum.Text = "Bilgisayar 10 saniye içinde kapatılıyor..."
-                ' The shutdown is only reached on the success path, and Windows waits 10 seconds
-                ' before it starts.
-                Process.Start("shutdown", "/s /t 10")
-            End If
+            GecmiseYaz(adimDosyaAdi)
+            IslemTamamlandi()
 
         Catch ex As OperationCanceledException
-            prgIndirme.Value = 0
-            lblDurum.Text = "İndirme iptal edildi."
-            lblAltyaziDurum.Text = "Altyazı iptal edildi."
-            Me.Text = "İptal edildi."
-
-            prgAltyazi.Visible = False
-            lblDurum.ForeColor = Color.Orange
-            TemizlemeYap(indirilenDosyaYolu)
-            IslemiSifirla()
+            IndirmeIptalEdildi()
 
         Catch ex As Exception
-            prgIndirme.Value = 0
-            lblDurum.Text = "Hata: " & ex.Message
-            lblAltyaziDurum.Text = "Hata oluştu."
-            Me.Text = "Hata oluştu."
-            prgAltyazi.Visible = False
-            lblDurum.ForeColor = Color.Red
-            MessageBox.Show("Hata Detayı:" & Environment.NewLine & ex.Message & Environment.NewLine & Environment.NewLine &
-                            "Lütfen biraz sonra tekrar deneyin.",
-                            "Hata", MessageBoxButtons.OK, MessageBoxIcon.Error)
-            IslemiSifirla()
+            IndirmeHatasi(ex)
+        End Try
+    End Function
+
+    ''' <summary>Puts the controls into the download state, with a new token and a running stopwatch.</summary>
+    Private Sub IndirmeyiBaslat()
+        indirmeDevamEdiyorMu = True
+        ' A new token source is made for each run so that an earlier cancellation does not affect
+        ' this download.
+        iptalKumandasi = New Threading.CancellationTokenSource()
+
+        kronometre.Restart()
+        btnIndir.Text = "İptal Et"
+        btnIndir.BackColor = Color.IndianRed
+        btnIndir.ForeColor = Color.White
+        btnDosyaAc.Enabled = False
+        btnTemizle.Enabled = False
+    End Sub
+
+    Private Function DosyaAdiDuzelt(adimDosyaAdi As String) As String
+        Dim yasakliKarakterler As Char() = Path.GetInvalidFileNameChars()
+        For Each karakter As Char In yasakliKarakterler
+            adimDosyaAdi = adimDosyaAdi.Replace(karakter, "_"c)
+        Next
+
+        ' Invalid filename characters become "_" and the name is capped at 100 characters, so
+        ' "a/b" becomes "a_b".
+        If adimDosyaAdi.Length > 100 Then adimDosyaAdi = adimDosyaAdi.Substring(0, 100)
+        Return adimDosyaAdi
+    End Function
+
+    ''' <summary>
+    ''' Where a download is saved: on the Desktop without asking when chkOtoKayit is set, else where
+    ''' the save dialog says; Nothing when the dialog is cancelled.
+    ''' </summary>
+    Private Function KayitYoluSec(adimDosyaAdi As String) As String
+        If chkOtoKayit.Checked Then
+            Dim indirilenler As String = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
+            Dim uzanti As String = If(rbMp4.Checked, ".mp4", ".mp3")
+            Return Path.Combine(indirilenler, adimDosyaAdi & uzanti)
+        End If
+        Dim kaydetPenceresi As New SaveFileDialog()
+        kaydetPenceresi.FileName = adimDosyaAdi
+
+        If rbMp4.Checked Then
+            kaydetPenceresi.Filter = "Video File|*.mp4"
+            kaydetPenceresi.DefaultExt = "mp4"
+        Else
+            kaydetPenceresi.Filter = "Audio File|*.mp3"
+            kaydetPenceresi.DefaultExt = "mp3"
+        End If
+
+        If kaydetPenceresi.ShowDialog() <> DialogResult.OK Then Return Nothing
+        Return kaydetPenceresi.FileName
+    End Function
+
+    ''' <summary>The stream of the chosen height; Nothing when every one is taller.</summary>
+    Private Function UyumluVideoBul(manifest As StreamManifest, hedefSayi As Integer) As IVideoStreamInfo
+        ' An exact height match is preferred. Otherwise the tallest stream not above the
+        ' target is used, so a 1080 target with 1440, 720 and 480 on offer picks 720.
+        Dim uyumluVideo = manifest.GetVideoStreams().
+                                        FirstOrDefault(Function(v) v.VideoQuality.MaxHeight = hedefSayi)
+
+        If uyumluVideo Is Nothing Then
+            uyumluVideo = manifest.GetVideoStreams().
+                                        OrderByDescending(Function(v) v.VideoQuality.MaxHeight).
+                   FirstOrDefault(Function(v) v.VideoQuality.MaxHeight <= hedefSayi)
+        End If
+        Return uyumluVideo
+    End Function
+
+    ''' <summary>Adds the download of indirilenDosyaYolu to the history in gecmis.txt.</summary>
+    Private Sub GecmiseYaz(adimDosyaAdi As String)
+        ' Errors while writing the history are ignored so they cannot turn a finished download
+        ' into a failure.
+        Try
+            Dim zaman As String = DateTime.Now.ToString("dd.MM.yyyy HH:mm")
+            ' Each history line has the form "dd.MM.yyyy HH:mm|name|path". The relative file
+            ' name resolves against the current working directory.
+            Dim kayit As String = $"{zaman}|{adimDosyaAdi}|{indirilenDosyaYolu}{Environment.NewLine}"
+            File.AppendAllText("gecmis.txt", kayit, System.Text.Encoding.UTF8)
+        Catch
+        End Try
+    End Sub
+
+    ''' <summary>The end of a finished download, then the shutdown when chkOtoKapat asks for it.</summary>
+    Private Sub IslemTamamlandi()
+        kronometre.Stop()
+        prgIndirme.Value = 100
+
+        lblDurum.Text = "Tüm işlemler " & kronometre.Elapsed.TotalSeconds.ToString("0") & " saniyede tamamlandı."
+        lblDurum.ForeColor = Color.Green
+        Me.Text = "Tamamlandı."
+
+        btnDosyaAc.Enabled = True
+        btnTemizle.Enabled = True
+        IslemiSifirla()
+        If chkOtoKapat.Checked Then
+            lblDurum.Text = "Bilgisayar 10 saniye içinde kapatılıyor..."
+            ' The shutdown is only reached on the success path, and Windows waits 10 seconds
+            ' before it starts.
+            Process.Start("shutdown", "/s /t 10")
+        End If
+    End Sub
+
+    Private Sub IndirmeIptalEdildi()
+        prgIndirme.Value = 0
+        lblDurum.Text = "İndirme iptal edildi."
+        lblAltyaziDurum.Text = "Altyazı iptal edildi."
+        Me.Text = "İptal edildi."
+
+        prgAltyazi.Visible = False
+        lblDurum.ForeColor = Color.Orange
+        TemizlemeYap(indirilenDosyaYolu)
+        IslemiSifirla()
+    End Sub
+
+    Private Sub IndirmeHatasi(ex As Exception)
+        prgIndirme.Value = 0
+        lblDurum.Text = "Hata: " & ex.Message
+        lblAltyaziDurum.Text = "Hata oluştu."
+        Me.Text = "Hata oluştu."
+        prgAltyazi.Visible = False
+        lblDurum.ForeColor = Color.Red
+        MessageBox.Show("Hata Detayı:" & Environment.NewLine & ex.Message & Environment.NewLine & Environment.NewLine &
+                        "Lütfen biraz sonra tekrar deneyin.",
+                        "Hata", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        IslemiSifirla()
+    End Sub
+
+    ''' <summary>
+    ''' Downloads every video of the loaded playlist into one folder named after it: MP4 at the
+    ''' chosen quality, or MP3 with its tags. The progress runs over the whole list.
+    ''' </summary>
+    Private Async Function PlaylistIndir() As Task
+        ' The list is kept here, so that loading another link meanwhile can't change it.
+        Dim videolar = aktifPlaylistVideolari
+        Dim klasor As String = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
+        If Not chkOtoKayit.Checked Then
+            Using klasorPenceresi As New FolderBrowserDialog()
+                If klasorPenceresi.ShowDialog() <> DialogResult.OK Then
+                    lblDurum.Text = "İptal edildi."
+                    Return
+                End If
+                klasor = klasorPenceresi.SelectedPath
+            End Using
+        End If
+        klasor = Path.Combine(klasor, DosyaAdiDuzelt(aktifPlaylistBaslik))
+        IndirmeyiBaslat()
+        Try
+            Directory.CreateDirectory(klasor)
+            Dim youtube As New YoutubeClient()
+            For sira As Integer = 0 To videolar.Count - 1
+                Dim video = videolar(sira)
+                Dim oncekiler As Integer = sira
+                Dim prog As New Progress(Of Double)(Sub(oran) IndirmeIlerlemesiGuncelle((oncekiler + oran) / videolar.Count))
+                Dim adimDosyaAdi As String = DosyaAdiDuzelt(video.Title)
+                lblAltyaziDurum.Text = $"{sira + 1}/{videolar.Count}: {video.Title}"
+                Dim manifest = Await youtube.Videos.Streams.GetManifestAsync(video.Id, iptalKumandasi.Token)
+                Dim enIyiSes = manifest.GetAudioOnlyStreams().GetWithHighestBitrate()
+                If rbMp4.Checked Then
+                    indirilenDosyaYolu = Path.Combine(klasor, adimDosyaAdi & ".mp4")
+                    Dim uyumluVideo = UyumluVideoBul(manifest, CInt(cmbKalite.SelectedItem.ToString().Replace("p", "")))
+                    If uyumluVideo Is Nothing Then Throw New Exception("Seçtiğiniz kalite mevcut değil.")
+                    Await youtube.Videos.DownloadAsync(New List(Of IStreamInfo) From {uyumluVideo, enIyiSes},
+                                                       New ConversionRequestBuilder(indirilenDosyaYolu).Build(), prog, iptalKumandasi.Token)
+                Else
+                    indirilenDosyaYolu = Path.Combine(klasor, adimDosyaAdi & ".mp3")
+                    Dim sesDosyaYolu As String = Path.Combine(klasor, adimDosyaAdi & "_temp." & enIyiSes.Container.Name)
+                    Await youtube.Videos.Streams.DownloadAsync(enIyiSes, sesDosyaYolu, prog, iptalKumandasi.Token)
+                    prgAltyazi.Visible = True
+                    Await FfmpegSesDonustur(sesDosyaYolu, indirilenDosyaYolu)
+                    prgAltyazi.Visible = False
+                    File.Delete(sesDosyaYolu)
+                    Await Mp3Etiketle(indirilenDosyaYolu, video.Title, video.Author.ChannelTitle, video.Thumbnails.GetWithHighestResolution().Url)
+                End If
+                GecmiseYaz(adimDosyaAdi)
+            Next
+            IslemTamamlandi()
+        Catch ex As OperationCanceledException
+            IndirmeIptalEdildi()
+        Catch ex As Exception
+            IndirmeHatasi(ex)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Downloads the link loaded through yt-dlp at the chosen height as MP4, or as MP3, then runs
+    ''' the FFmpeg step when cutting or changing the volume. yt-dlp's own lines give the progress.
+    ''' </summary>
+    Private Async Function YtDlpIndir() As Task
+        Dim kayitYolu As String = KayitYoluSec(DosyaAdiDuzelt(ytDlpBaslik))
+        If kayitYolu Is Nothing Then
+            lblDurum.Text = "İptal edildi."
+            Return
+        End If
+        indirilenDosyaYolu = kayitYolu
+        IndirmeyiBaslat()
+        Try
+            Dim isleme As Boolean = chkKes.Checked OrElse chkSessiz.Checked OrElse numSesSeviyesi.Value <> 100
+            ' yt-dlp adds the extension itself: "Klip.%(ext)s", or "Klip_temp.%(ext)s" when FFmpeg follows.
+            Dim sablon As String = Path.ChangeExtension(indirilenDosyaYolu, Nothing) & If(isleme, "_temp", "") & ".%(ext)s"
+            Dim indirilen As String = sablon.Replace("%(ext)s", If(rbMp4.Checked, "mp4", "mp3"))
+            Dim yukseklik As String = If(cmbKalite.SelectedItem IsNot Nothing, cmbKalite.SelectedItem.ToString().Replace("p", ""), "1080")
+            Dim bicim As String = If(rbMp4.Checked,
+                $"-f ""bv*[height<={yukseklik}]+ba/b[height<={yukseklik}]/b"" --merge-output-format mp4 --remux-video mp4",
+                "-f ""ba/b"" -x --audio-format mp3")
+            Dim prog As IProgress(Of Double) = New Progress(Of Double)(AddressOf IndirmeIlerlemesiGuncelle)
+            Dim takip As Action(Of String) =
+                Sub(satir)
+                    Dim eslesme = System.Text.RegularExpressions.Regex.Match(satir, "^\[download\]\s+([\d.]+)%")
+                    If eslesme.Success Then prog.Report(Double.Parse(eslesme.Groups(1).Value, Globalization.CultureInfo.InvariantCulture) / 100)
+                End Sub
+            Dim argumanlar As String = $"--newline --no-warnings --no-playlist {bicim} -o ""{sablon}"" ""{ytDlpUrl.Replace("""", "%22")}"""
+            Dim sonuc = Await Task.Run(Function() ProcessCalistir("yt-dlp.exe", argumanlar, "", takip))
+            If sonuc.Item3 <> 0 Then Throw New Exception(sonuc.Item2.Trim())
+            If isleme Then
+                prgAltyazi.Visible = True
+                Await FfmpegIleIsle(indirilen, "", indirilenDosyaYolu)
+                File.Delete(indirilen)
+                prgAltyazi.Visible = False
+            End If
+            GecmiseYaz(ytDlpBaslik)
+            IslemTamamlandi()
+        Catch ex As OperationCanceledException
+            IndirmeIptalEdildi()
+        Catch ex As Exception
+            IndirmeHatasi(ex)
         End Try
     End Function
 
@@ -313,14 +455,14 @@ Partial Public Class Form1
     Private Sub IslemiSifirla()
         indirmeDevamEdiyorMu = False
         btnIndir.Text = If(playlistModu, "Listeyi İndir", If(ytDlpModu, "Başlat", "İndirme ve Altyazı İşlemlerini Başlat"))
-        btnIndir.BackColor = SystemColors.Control
-        btnIndir.ForeColor = SystemColors.ControlText
-        btnIndir.UseVisualStyleBackColor = True
+        TemaUygula(btnIndir)
         btnTemizle.Enabled = True
     End Sub
 
     ''' <summary>Shows a download progress of 0 to 1 on prgIndirme and in the status.</summary>
     Private Sub IndirmeIlerlemesiGuncelle(oran As Double)
+        ' A report that arrives after the download has ended changes nothing.
+        If Not indirmeDevamEdiyorMu Then Return
         Dim yuzde As Integer = CInt(Math.Max(0, Math.Min(1, oran)) * 100)
         prgIndirme.Value = yuzde
         lblDurum.Text = $"İndiriliyor... %{yuzde}"
@@ -422,7 +564,7 @@ Partial Public Class Form1
 
     ''' <summary>
     ''' Removes what a cancelled download left: the file, its _temp files (e.g. "Klip_temp.mp4" or
-    ''' "Şarkı_temp.webm") and its .srt.
+    ''' "Şarkı_temp.webm"), its partial files and its .srt.
     ''' </summary>
     Private Sub TemizlemeYap(dosyaYolu As String)
         If String.IsNullOrEmpty(dosyaYolu) Then Return
@@ -430,6 +572,8 @@ Partial Public Class Form1
         Dim klasor As String = Path.GetDirectoryName(dosyaYolu)
         If Directory.Exists(klasor) Then
             silinecekler.AddRange(Directory.GetFiles(klasor, Path.GetFileNameWithoutExtension(dosyaYolu) & "_temp*"))
+            ' What a download leaves beside the file while it runs: "Klip.mp4.part", "Klip.mp4.part0.mp4"...
+            silinecekler.AddRange(Directory.GetFiles(klasor, Path.GetFileName(dosyaYolu) & ".*"))
         End If
         For Each dosya As String In silinecekler
             Try

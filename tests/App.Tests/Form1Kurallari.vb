@@ -131,10 +131,6 @@ Public Class Form1Kurallari
         Return Double.Parse(satir.Split(":"c)(1).Replace("dB", "").Trim(), Globalization.CultureInfo.InvariantCulture)
     End Function
 
-    Private Shared Function Kare(dosya As String) As String
-        Return Calistir("sh", $"-c ""ffmpeg -v error -ss 1 -i '{dosya}' -frames:v 1 -f rawvideo -pix_fmt gray - | md5sum""")
-    End Function
-
     Private Shared Function BosPort() As Integer
         Dim dinleyici As New Sockets.TcpListener(IPAddress.Loopback, 0)
         dinleyici.Start()
