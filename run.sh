@@ -92,8 +92,10 @@ case "${1:-}" in
   hotstar)
     install
     dotnet build "$root/src/Hotstar/Hotstar.csproj"
+    mkdir -p "$work"
+    standins
     display
-    mkdir -p "$work" && cd "$work" && exec mono "$csexe"
+    cd "$work" && mono "$csexe"
     ;;
   *) echo "usage: $0 test | vb | hotstar" >&2; exit 2 ;;
 esac

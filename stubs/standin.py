@@ -9,10 +9,16 @@ catalog.json; ids, sizes, lengths and bit rates are read from the files.
   details, stream manifests and bytes, captions, playlists and their videos; thumbnails.
 - This machine's own site (127.0.0.1, outside the proxy): a page per HLS clip that yt-dlp's generic
   extractor reads (JSON-LD pointing at an HLS master playlist), the playlists and segments.
+- Hotstar (getcdn.hotstar.com, account.hotstar.com, hotstar.akamaized.net) and Voot (wapi.voot.com,
+  cdnapi.voot.com), plain HTTP at the addresses that Common names: a page id's playback address and
+  details, a media's details and flavours, and the HLS clips: a master playlist whose variants
+  follow the bit-rate list in its path, setting the hdntl and _alid_ cookies, variant playlists with
+  absolute segment links, the segments.
 
 usage: standin.py CATALOG MEDIA_DIR PORT CERT_PEM
 """
 import glob
+import hashlib
 import http.server
 import json
 import os
@@ -131,6 +137,9 @@ make_media(CATALOG_DATA)
 VIDEOS = read_youtube(CATALOG_DATA)
 HLS = read_hls(CATALOG_DATA)
 PLAYLISTS = {p['id']: p for p in CATALOG_DATA['playlists']}
+HOTSTAR = {h['id']: h for h in CATALOG_DATA['hotstar']}
+VOOT = {v['id']: v for v in CATALOG_DATA['voot']}
+STREAM_HOST = 'hotstar.akamaized.net'
 
 
 def text(value):
@@ -222,6 +231,14 @@ def hls_media(host, name, rate):
     """The variant's own playlist, its segments as absolute links."""
     return '\n'.join(f'http://{host}/hls/{name}/{rate}/{line}' if line.endswith('.ts') else line
                      for line in HLS[name]['variants'][rate]['lines'])
+
+
+def signature(*parts):
+    return hashlib.sha256('~'.join(map(str, parts)).encode()).hexdigest()[:20]
+
+
+def hotstar_error(message):
+    return json.dumps({'errorDescription': '404', 'message': message, 'resultCode': 'KO'})
 
 
 def site_page(name):
@@ -335,6 +352,51 @@ class Handler(http.server.BaseHTTPRequestHandler):
             self.send_file(f'{MEDIA}/hls/{name}/poster.jpg', 'image/jpeg')
         else:
             self.send_file(f'{MEDIA}/hls/{name}/{int(parts[2])}/{parts[3]}', 'video/mp2t')
+
+
+    # Hotstar and Voot
+    def route_getcdn_hotstar_com(self, path, query, body):
+        page = HOTSTAR.get(query.get('id'))
+        if not page:
+            return self.reply(200, hotstar_error('Content not found'), 'application/json')
+        expires = int(time.time()) + 3600
+        rates = ','.join(map(str, page['rates']))
+        src = (f"http://{STREAM_HOST}/hls/{page['media']}/{page['id']}_,{rates},.mp4.csmil/master.m3u8"
+               f"?hdnea=exp={expires}~hmac={signature(page['id'], expires)}")
+        self.reply(200, json.dumps({'errorDescription': '200', 'resultCode': 'OK', 'resultObj': {'src': src}}),
+                   'application/json')
+
+    def route_account_hotstar_com(self, path, query, body):
+        page = HOTSTAR.get(query.get('contentId'))
+        if not page:
+            return self.reply(200, hotstar_error('Content not found'), 'application/json')
+        seconds = max(v['seconds'] for v in HLS[page['media']]['variants'].values())
+        info = {'contentId': page['id'], 'contentTitle': page['title'], 'episodeNumber': page['episode'],
+                'duration': str(round(seconds))}
+        self.reply(200, json.dumps({'errorDescription': '200', 'resultCode': 'OK', 'resultObj': {'contentInfo': [info]}}),
+                   'application/json')
+
+    def route_hotstar_akamaized_net(self, path, query, body):
+        parts = path.strip('/').split('/')
+        expires = int(time.time()) + 3600
+        rates = [int(r) for r in parts[2].split(',') if r.isdigit() and int(r) in HLS[parts[1]]['variants']]
+        cookies = [('Set-Cookie', f'hdntl=exp={expires}~hmac={signature(path, expires)}; path=/; domain={STREAM_HOST}'),
+                   ('Set-Cookie', f'_alid_={signature(parts[1], expires)}; path=/; domain={STREAM_HOST}')]
+        self.route_hls(parts, STREAM_HOST, rates, cookies)
+
+    def route_wapi_voot_com(self, path, query, body):
+        media = VOOT[str(body['MediaID'])]
+        self.reply(200, json.dumps({'status': 'ok', 'assets': {
+            'MediaID': media['id'], 'MediaName': media['name'], 'EntryId': '0_' + media['id']}}), 'application/json')
+
+    def route_cdnapi_voot_com(self, path, query, body):
+        entry = query['entryId']
+        media = VOOT[entry[2:]]
+        variants = HLS[media['media']]['variants']
+        flavors = [{'id': f'{entry}_{rate}', 'entryId': entry, 'width': variants[rate]['width'],
+                    'height': variants[rate]['height'], 'bitrate': variants[rate]['bandwidth'] // 1000,
+                    'frameRate': variants[rate]['fps'], 'description': variants[rate]['codec']} for rate in media['rates']]
+        self.reply(200, json.dumps([{'id': entry, 'name': media['name']}, {'flavorAssets': flavors}]), 'application/json')
 
 
 class Server(http.server.ThreadingHTTPServer):
