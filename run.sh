@@ -29,12 +29,13 @@ tools_in() {
   ln -sf "$(command -v ffmpeg)" "$1/ffmpeg.exe"
 }
 
-# A local CA that Mono trusts, and the stand-in's certificate for the HTTPS hosts it answers.
+# A local CA that Mono trusts, and the stand-in's certificate for the HTTPS hosts it answers. Each CA
+# gets a subject of its own: cert-sync files them by subject, and a second one of the same would clash.
 certs() {
   local d="$work/certs"
   [ -f "$d/standin.pem" ] && return
   mkdir -p "$d"
-  openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj "/CN=Video downloaders stand-in CA" \
+  openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj "/CN=Video downloaders stand-in CA $(date +%s%N)" \
     -addext basicConstraints=critical,CA:TRUE -addext keyUsage=critical,keyCertSign,cRLSign \
     -keyout "$d/ca.key" -out "$d/ca.crt" 2>/dev/null
   openssl req -newkey rsa:2048 -nodes -subj "/CN=www.youtube.com" -keyout "$d/host.key" -out "$d/host.csr" 2>/dev/null
