@@ -135,6 +135,8 @@ namespace VideoDownloader
             try
             {
                 lblLoading.Visible = true;
+                // The fetch below holds the window, so the label is painted now.
+                lblLoading.Refresh();
                 ResetToDefaultControls();
                 tbVideoUrl.Text = videoPageUrl;
                 var isValidUrl = Common.IsValidUrl(videoPageUrl);
@@ -217,6 +219,8 @@ namespace VideoDownloader
             try
             {
                 lblLoading.Visible = true;
+                // The fetch below holds the window, so the label is painted now.
+                lblLoading.Refresh();
                 ResetToDefaultControls();
                 tbVideoUrl.Text = videoPageUrl;
                 var isValidUrl = Common.IsValidUrl(videoPageUrl);

@@ -42,8 +42,12 @@ public class JobTests
     [Fact]
     public void H1_HotstarListsVariantsHighestFirstWith720Recommended()
     {
-        using (var form = Fetch("rdbHotstar", HotstarPage))
+        using (var form = new DownloadFromHotstar())
         {
+            var loadingShown = false;
+            Field<Label>(form, "lblLoading").Paint += (sender, e) => loadingShown = true;
+            Fetch("rdbHotstar", HotstarPage, form);
+            Assert.True(loadingShown);
             Assert.Equal("River Town - Episode 12", Text(form, "lblVideoContentDetails"));
             Assert.Equal(new[] { "1080p(1920x1080)", "900p(1600x900)", "* 720p(1280x720) - Recommended", "480p(854x480)", "360p(640x360)", "234p(416x234)", "180p(320x180)" },
                 Variants(form));
