@@ -212,7 +212,8 @@ Partial Public Class Form1
             Dim video = UyumluVideoBul(aktifManifest, CInt(cmbKalite.SelectedItem.ToString().Replace("p", "")))
             If video IsNot Nothing Then boyut += video.Size.MegaBytes
         End If
-        lblBoyut.Text = $"Tahmini Boyut: {boyut:0.0} MB"
+        ' Label3 beside it already says "Tahmini Boyut:".
+        lblBoyut.Text = $"{boyut:0.0} MB"
     End Sub
 
     ' ================== OLAYLAR ==================

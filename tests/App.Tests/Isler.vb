@@ -19,7 +19,10 @@ Public Class Isler
         Assert.Equal("00:00:06", form.mskBitis.Text)
         Assert.Equal(New Object() {"360p", "240p"}, form.cmbKalite.Items.Cast(Of Object)().ToArray())
         Assert.Equal("240p", form.cmbKalite.SelectedItem)
-        Assert.Matches("^Tahmini Boyut: \d+[.,]\d MB$", form.lblBoyut.Text)
+        Assert.Matches("^\d+[.,]\d MB$", form.lblBoyut.Text)
+        Dim boyut240 = form.lblBoyut.Text
+        form.cmbKalite.SelectedItem = "360p"
+        Assert.NotEqual(boyut240, form.lblBoyut.Text)
         Assert.Equal(form.pbResim.ClientSize, form.pbResim.Image.Size)
         Assert.Equal("tr", Alan(form, "bulunanDilKodu"))
         Assert.NotNull(Alan(form, "aktifManifest"))
