@@ -22,7 +22,6 @@ import hashlib
 import http.server
 import json
 import os
-import re
 import shutil
 import ssl
 import subprocess
