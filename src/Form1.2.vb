@@ -71,7 +71,7 @@ Partial Public Class Form1
             ' The hh field shows hours within a day only, so 25 hours prints as 01:00:00.
             lblSure.Text = $"{aktifPlaylistVideolari.Count} video | Toplam ~{toplamSure:hh\:mm\:ss}"
 
-            lblBoyut.Text = "Tahmini Boyut: seçimle değişir"
+            lblBoyut.Text = "seçimle değişir"
 
             Try
                 If aktifPlaylistVideolari.Count > 0 Then
@@ -500,7 +500,7 @@ Partial Public Class Form1
                         lblSure.Text = "Süre: bilinmiyor"
                     End If
 
-                    lblBoyut.Text = "Tahmini Boyut: önceden hesaplanamıyor"
+                    lblBoyut.Text = "önceden hesaplanamıyor"
                 End Using
             Catch ex As Exception
                 lblDurum.Text = "Video bilgisi okunamadı: " & ex.Message

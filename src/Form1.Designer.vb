@@ -148,7 +148,7 @@ Partial Class Form1
         cmbKalite.Items.AddRange(New Object() {"1080p", "720p", "480p", "360p", "240p"})
         cmbKalite.Location = New Point(5, 22)
         cmbKalite.Name = "cmbKalite"
-        cmbKalite.Size = New Size(127, 23)
+        cmbKalite.Size = New Size(94, 23)
         cmbKalite.TabIndex = 5
         ' GroupBox2
         GroupBox2.Controls.Add(Label3)
@@ -164,14 +164,14 @@ Partial Class Form1
         GroupBox2.Text = "Video Kalitesi:"
         ' Label3
         Label3.AutoSize = True
-        Label3.Location = New Point(137, 25)
+        Label3.Location = New Point(104, 25)
         Label3.Name = "Label3"
         Label3.Size = New Size(86, 15)
         Label3.TabIndex = 7
         Label3.Text = "Tahmini Boyut:"
         ' lblBoyut
         lblBoyut.AutoSize = True
-        lblBoyut.Location = New Point(195, 25)
+        lblBoyut.Location = New Point(190, 25)
         lblBoyut.Name = "lblBoyut"
         lblBoyut.Size = New Size(12, 15)
         lblBoyut.TabIndex = 6

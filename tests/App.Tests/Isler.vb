@@ -23,6 +23,7 @@ Public Class Isler
         Dim boyut240 = form.lblBoyut.Text
         form.cmbKalite.SelectedItem = "360p"
         Assert.NotEqual(boyut240, form.lblBoyut.Text)
+        Assert.True(form.lblBoyut.Left >= form.Label3.Right, "lblBoyut starts inside Label3")
         Assert.Equal(form.pbResim.ClientSize, form.pbResim.Image.Size)
         Assert.Equal("tr", Alan(form, "bulunanDilKodu"))
         Assert.NotNull(Alan(form, "aktifManifest"))
@@ -118,6 +119,7 @@ Public Class Isler
         Assert.Equal("Kanal: Gezgin", form.lblYazar.Text)
         Assert.Equal("2 video | Toplam ~00:00:07", form.lblSure.Text)
         Assert.Equal(New Object() {"480p", "240p"}, form.cmbKalite.Items.Cast(Of Object)().ToArray())
+        Assert.Equal("seçimle değişir", form.lblBoyut.Text)
         Assert.Equal("Listeyi İndir", form.btnIndir.Text)
         Assert.False(form.chkKes.Checked OrElse form.chkKes.Enabled)
         form.Close()
@@ -144,6 +146,8 @@ Public Class Isler
         Assert.Equal("Kaynak: Yerel Site", form.lblYazar.Text)
         Assert.Equal("Süre: 00:00:04", form.lblSure.Text)
         Assert.Equal("Başlat", form.btnIndir.Text)
+        Assert.Equal("önceden hesaplanamıyor", form.lblBoyut.Text)
+        Assert.True(form.lblBoyut.Right <= form.GroupBox2.ClientSize.Width, "the estimate runs out of its box")
         Assert.NotNull(form.pbResim.Image)
 
         File.Move("yt-dlp.exe", "yt-dlp.exe.yok")
