@@ -226,22 +226,29 @@ Partial Public Class Form1
         If Clipboard.ContainsText() Then sonPanoMetni = Clipboard.GetText().Trim()
     End Sub
 
+    ' The last load that txtUrl started; the next one waits for it.
+    Private sonYukleme As Task = Task.CompletedTask
+
     ''' <summary>
-    ''' A playlist link, a YouTube video link or another site's link is loaded as it is pasted; a
-    ''' YouTube link that is not yet whole (being typed) waits.
+    ''' A playlist link, a YouTube video link or another site's link is loaded once the box has held
+    ''' it for half a second (typing has paused) and the load before has ended, so that the window
+    ''' shows the link in the box, not a part of it typed earlier.
     ''' </summary>
     Private Async Sub txtUrl_TextChanged(sender As Object, e As EventArgs) Handles txtUrl.TextChanged
         Dim url As String = txtUrl.Text.Trim()
+        Await Task.Delay(500)
+        Await sonYukleme
+        If txtUrl.Text.Trim() <> url Then Return
         Dim listeId = If(url.Contains("list="), YoutubeExplode.Playlists.PlaylistId.TryParse(url), Nothing)
         If url = "" Then
             BilgileriTemizle()
         ElseIf listeId.HasValue Then
-            Await PlaylistBilgisiGetir(url, listeId.Value.Value)
+            sonYukleme = PlaylistBilgisiGetir(url, listeId.Value.Value)
         ElseIf VideoId.TryParse(url).HasValue Then
-            Await VideoBilgisiGetir(url)
+            sonYukleme = VideoBilgisiGetir(url)
         ElseIf url.StartsWith("http", StringComparison.OrdinalIgnoreCase) AndAlso Uri.IsWellFormedUriString(url, UriKind.Absolute) AndAlso
                Not (url.Contains("youtube.com/") OrElse url.Contains("youtu.be/")) Then
-            Await YtDlpVideoBilgisiGetir(url)
+            sonYukleme = YtDlpVideoBilgisiGetir(url)
         End If
     End Sub
 

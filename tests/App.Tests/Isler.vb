@@ -114,7 +114,17 @@ Public Class Isler
     Public Sub V6_PlaylistBilgileriYuklenir()
         Dim form = YeniForm()
         form.chkKes.Checked = True
-        Yukle(form, Liste)
+        ' Typed by hand, three keys at a time: only the whole link is loaded, not a part of it.
+        Dim durumlar As New List(Of String)
+        AddHandler form.lblDurum.TextChanged, Sub() durumlar.Add(form.lblDurum.Text)
+        For i As Integer = 0 To Liste.Length - 1 Step 3
+            form.txtUrl.Text &= Liste.Substring(i, Math.Min(3, Liste.Length - i))
+            Dim tus = DateTime.Now.AddMilliseconds(100)
+            Bekle(Function() DateTime.Now > tus)
+        Next
+        Bekle(Function() durumlar.Contains("Playlist hazır. 2 video bulundu."))
+        Assert.Equal({"Liste bilgileri yükleniyor...", "Playlist hazır. 2 video bulundu."}, durumlar)
+        Assert.True(form.btnIndir.Enabled)
         Assert.Equal("📋 Playlist: Gezi Listesi", form.lblVideoAdi.Text)
         Assert.Equal("Kanal: Gezgin", form.lblYazar.Text)
         Assert.Equal("2 video | Toplam ~00:00:07", form.lblSure.Text)
