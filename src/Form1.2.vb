@@ -222,6 +222,8 @@ Partial Public Class Form1
 
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ArayuzDurumunuGuncelle()
+        ' Takes every control's own colours before a download or the dark theme changes them.
+        TemaUygula(Me)
         ' A link already on the clipboard at start is not a new one.
         If Clipboard.ContainsText() Then sonPanoMetni = Clipboard.GetText().Trim()
     End Sub
@@ -397,19 +399,23 @@ Partial Public Class Form1
         TemaUygula(Me)
     End Sub
 
+    ' The back and fore colour each control had at start (Form1_Load), which the light theme gives back.
+    Private ReadOnly ilkRenkler As New Dictionary(Of Control, Color())
+
     ''' <summary>
     ''' Gives a control and all it holds the dark colours while chkKoyuMod is set, else their own.
     ''' btnYaziRengi keeps its colour: it is the subtitle colour.
     ''' </summary>
     Private Sub TemaUygula(kontrol As Control)
         If kontrol IsNot btnYaziRengi Then
+            If Not ilkRenkler.ContainsKey(kontrol) Then ilkRenkler(kontrol) = {kontrol.BackColor, kontrol.ForeColor}
             If chkKoyuMod.Checked Then
                 Dim girdiMi As Boolean = TypeOf kontrol Is TextBoxBase OrElse TypeOf kontrol Is ComboBox OrElse TypeOf kontrol Is UpDownBase
                 kontrol.BackColor = If(girdiMi, Color.FromArgb(45, 45, 48), Color.FromArgb(30, 30, 30))
                 kontrol.ForeColor = Color.Gainsboro
             Else
-                kontrol.ResetBackColor()
-                kontrol.ResetForeColor()
+                kontrol.BackColor = ilkRenkler(kontrol)(0)
+                kontrol.ForeColor = ilkRenkler(kontrol)(1)
                 If TypeOf kontrol Is ButtonBase Then DirectCast(kontrol, ButtonBase).UseVisualStyleBackColor = True
             End If
         End If

@@ -250,13 +250,15 @@ Public Class Isler
     <Fact>
     Public Sub V14_KoyuModAcilipKapanir()
         Dim form = YeniForm()
+        Dim renkler = Function() {form.BackColor, form.txtUrl.BackColor, form.numSesSeviyesi.BackColor, form.numSesSeviyesi.ForeColor, form.Label5.ForeColor}
+        Dim ilk = renkler()
         form.chkKoyuMod.Checked = True
         Assert.Equal(Color.FromArgb(30, 30, 30), form.BackColor)
         Assert.Equal(Color.FromArgb(45, 45, 48), form.txtUrl.BackColor)
         Assert.Equal(Color.White, form.btnYaziRengi.BackColor)
         form.chkKoyuMod.Checked = False
-        Assert.Equal(SystemColors.Control, form.BackColor)
-        Assert.Equal(SystemColors.Window, form.txtUrl.BackColor)
+        Assert.Equal(ilk, renkler())
+        Assert.Equal(SystemColors.AppWorkspace, form.Label5.ForeColor)
         form.Close()
     End Sub
 
