@@ -306,7 +306,7 @@ namespace VideoDownloader
             {
                 var videoDetail = v.videoDetail;
                 var resolution = videoDetail.RESOLUTION;
-                var width = (videoDetail.WIDTH);
+                var width = (videoDetail.HEIGHT);
                 var text = width + "p";
                 if (String.IsNullOrEmpty(width))
                 {
@@ -339,7 +339,7 @@ namespace VideoDownloader
             VideoDetailsPanel.Visible = true;
             pnlVideoResolutions.Controls.Clear();
             var rdbuttons = new List<RadioButton>();
-            videos.Reverse();
+            videos = new JArray(videos.Reverse());
             videos.Select((v, i) => new { index = i, videoDetail = v }).ToList().ForEach(v =>
             {
                 var videoDetail = (JObject)v.videoDetail;
@@ -350,8 +350,8 @@ namespace VideoDownloader
                 var flavorId = Common.GetKeyValueFromObject(videoDetail, "id");
                 var entryId = Common.GetKeyValueFromObject(videoDetail, "entryId");
                 var description = Common.GetKeyValueFromObject(videoDetail, "description");
-                var resolution = height + "x" + width;
-                var text = width + "p";
+                var resolution = width + "x" + height;
+                var text = height + "p";
                 var value = text + "|" + entryId + "|" + flavorId;
                 text = text + "(" + resolution + ")";
 
@@ -392,6 +392,8 @@ namespace VideoDownloader
             if (String.IsNullOrEmpty(responseContent))
             {
                 contentWithCookies = Common.FetchUrlResponseWithCookies(m3u8Url);
+                if (contentWithCookies.Count <= 0)
+                    return null;
                 responseContent = contentWithCookies[0];
                 responseCookeString = contentWithCookies[1];
             }
@@ -419,13 +421,16 @@ namespace VideoDownloader
                 if (selectedResolutionRadioButton == null)
                     return;
                 var bathFilePath = CreateAndGetBatchFileToDownload(selectedResolutionRadioButton);
-                Process myProcess = new Process();
-                myProcess.StartInfo.FileName = bathFilePath;
-                myProcess.StartInfo.WorkingDirectory = "";
-                myProcess.Start();
+                using (Process myProcess = new Process())
+                {
+                    myProcess.StartInfo.FileName = bathFilePath;
+                    myProcess.StartInfo.WorkingDirectory = "";
+                    myProcess.Start();
+                }
             }
             catch (Exception exception)
             {
+                lblVideoErrorDetails.Text = "Something went wrong in starting the video download.";
             }
         }
 

@@ -39,6 +39,7 @@ namespace VideoDownloader
             if (string.IsNullOrEmpty(responseStr))
             {
                 urlResponse = Common.FetchUrlResponseWithCookies(manifestUrl);
+                if (urlResponse.Count <= 0) return;
                 responseStr = urlResponse[0];
                 cookie = urlResponse[1];
             }
@@ -115,6 +116,7 @@ namespace VideoDownloader
             Common.CheckDirectoryExistence(downloadLocation);
             int totalParts = lstVideoSegments.Count;
             if (totalParts > 0) pnlDownloadProgress.Visible = true;
+            var failedParts = new List<int>();
 
             lstVideoSegments.ForEach(video =>
             {
@@ -128,12 +130,14 @@ namespace VideoDownloader
                 // the same file name would overwrite each other.
                 var filename = Path.GetFileName(uri.LocalPath);
                 var bytes = FetchFileBytesWithCookies(video.URL, cookies);
+                if (bytes == null) failedParts.Add(video.ID);
                 lblDownloadFileProgress.Text = "fetched details online. now downloading...";
 
                 Common.CreateFile(downloadLocation + "//" + filename, bytes);
                 lblDownloadFileProgress.Text = "downloading complete...";
 
             });
+            if (failedParts.Any()) lblDownloadFileProgress.Text = "downloading failed for part(s) " + string.Join(", ", failedParts) + "...";
         }
 
         private void DownloadFile(string url, string downloadLocation)

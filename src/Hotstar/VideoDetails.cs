@@ -14,7 +14,7 @@ namespace VideoDownloader
         public string CODECS { get; set; }
         public string URL { get; set; }
 
-        public string WIDTH => string.IsNullOrEmpty(RESOLUTION) || RESOLUTION.Split('x').Count() <= 1 ? string.Empty : RESOLUTION.Split('x')[1];
-        public string HEIGHT => string.IsNullOrEmpty(RESOLUTION) || RESOLUTION.Split('x').Count() <= 1 ? string.Empty : RESOLUTION.Split('x')[0];
+        public string WIDTH => string.IsNullOrEmpty(RESOLUTION) || RESOLUTION.Split('x').Count() <= 1 ? string.Empty : RESOLUTION.Split('x')[0];
+        public string HEIGHT => string.IsNullOrEmpty(RESOLUTION) || RESOLUTION.Split('x').Count() <= 1 ? string.Empty : RESOLUTION.Split('x')[1];
     }
 }

@@ -1,7 +1,13 @@
+using System;
+using System.Collections.Generic;
 using System.Diagnostics;
 using System.IO;
 using System.Linq;
+using System.Net;
+using System.Net.Sockets;
 using System.Reflection;
+using System.Text;
+using System.Threading.Tasks;
 using System.Windows.Forms;
 using VideoDownloader;
 using Xunit;
@@ -66,7 +72,7 @@ public class JobTests
         {
             Assert.Equal("Mountain Song", Text(form, "lblVideoContentDetails"));
             var variants = Variants(form);
-            Assert.Equal(new[] { "* 1280p(720x1280)", "640p(360x640)", "416p(234x416)" }, variants.Select(v => v.Split(new[] { " - " }, 0)[0]));
+            Assert.Equal(new[] { "* 720p(1280x720)", "360p(640x360)", "234p(416x234)" }, variants.Select(v => v.Split(new[] { " - " }, 0)[0]));
             Assert.All(variants, v => Assert.Matches(@" - Bitrate=\d+ - FrameRate=25 - h264 ", v));
             Fetch("rdbVoot", "http://www.voot.com/shows/mountain-song/1/450099", form);
             Assert.Equal("Something went wrong in fetching video details.", Text(form, "lblVideoErrorDetails"));
@@ -117,6 +123,41 @@ public class JobTests
             Assert.Equal(new[] { "seg0.ts", "seg1.ts" }, Directory.GetFiles(folder).Select(Path.GetFileName).OrderBy(f => f));
             Assert.Equal("1080", Probe(Path.Combine(folder, "seg0.ts")));
             Assert.False(Field<TextBox>(form, "tbFileName").Enabled);
+
+            // A segment that can't be fetched is reported, not shown as done.
+            using (var site = new HttpListener())
+            {
+                var free = new TcpListener(IPAddress.Loopback, 0);
+                free.Start();
+                var prefix = "http://127.0.0.1:" + ((IPEndPoint)free.LocalEndpoint).Port + "/";
+                free.Stop();
+                var pages = new Dictionary<string, string>
+                {
+                    ["/master.m3u8"] = "#EXTM3U\n#EXT-X-STREAM-INF:BANDWIDTH=1,RESOLUTION=2x2\n" + prefix + "v.m3u8\n",
+                    ["/v.m3u8"] = "#EXTM3U\n#EXTINF:1,\n" + prefix + "a.ts\n#EXTINF:1,\n" + prefix + "b.ts\n#EXT-X-ENDLIST\n",
+                    ["/a.ts"] = "a"
+                };
+                site.Prefixes.Add(prefix);
+                site.Start();
+                Task.Run(() =>
+                {
+                    while (true)
+                    {
+                        var context = site.GetContext();
+                        var found = pages.TryGetValue(context.Request.Url.AbsolutePath, out var page);
+                        context.Response.StatusCode = found ? 200 : 404;
+                        var bytes = Encoding.UTF8.GetBytes(found ? page : "");
+                        context.Response.OutputStream.Write(bytes, 0, bytes.Length);
+                        context.Response.Close();
+                    }
+                });
+                Field<Button>(form, "btnClearAll").PerformClick();
+                Field<TextBox>(form, "tbManifestUrl").Text = prefix + "master.m3u8";
+                Field<TextBox>(form, "tbFileName").Text = "o1-part";
+                Field<Button>(form, "btnCreateLiveStreamerUrl").PerformClick();
+                Assert.Equal(new[] { "a.ts" }, Directory.GetFiles(Common.BaseApplicationDownloadPath + "o1-part").Select(Path.GetFileName));
+                Assert.Equal("downloading failed for part(s) 2...", Text(form, "lblDownloadFileProgress"));
+            }
         }
     }
 
