@@ -68,8 +68,8 @@ Partial Public Class Form1
                     toplamSure += pv.Duration.Value
                 End If
             Next
-            ' The hh field shows hours within a day only, so 25 hours prints as 01:00:00.
-            lblSure.Text = $"{aktifPlaylistVideolari.Count} video | Toplam ~{toplamSure:hh\:mm\:ss}"
+            ' The hours count whole days too, so 25 hours prints as 25:00:00.
+            lblSure.Text = $"{aktifPlaylistVideolari.Count} video | Toplam ~{Math.Floor(toplamSure.TotalHours):00}:{toplamSure:mm\:ss}"
 
             lblBoyut.Text = "seçimle değişir"
 

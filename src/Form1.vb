@@ -111,7 +111,7 @@ Partial Public Class Form1
                 Dim tempDosyaKullanilacakMi As Boolean = altyaziAyarlarMi OrElse sesAyarligarMi
 
                 Dim tempDosyaYolu As String = indirilenDosyaYolu
-                If tempDosyaKullanilacakMi Then tempDosyaYolu = indirilenDosyaYolu.Replace(".mp4", "_temp.mp4")
+                If tempDosyaKullanilacakMi Then tempDosyaYolu = Path.ChangeExtension(indirilenDosyaYolu, Nothing) & "_temp.mp4"
 
                 Dim request = New ConversionRequestBuilder(tempDosyaYolu).Build()
 
@@ -183,7 +183,7 @@ Partial Public Class Form1
                 Dim uzanti As String = "." & enIyiSes.Container.Name
                 ' Audio is saved in its native container before conversion, so "Song.mp3" first
                 ' becomes, for example, "Song_temp.webm".
-                Dim sesDosyaYolu As String = indirilenDosyaYolu.Replace(".mp3", "_temp" & uzanti)
+                Dim sesDosyaYolu As String = Path.ChangeExtension(indirilenDosyaYolu, Nothing) & "_temp" & uzanti
 
                 lblDurum.Text = "Ses dosyası indiriliyor..."
                 Await youtube.Videos.Streams.DownloadAsync(enIyiSes, sesDosyaYolu, prog, iptalKumandasi.Token)
