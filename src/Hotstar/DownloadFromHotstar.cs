@@ -114,7 +114,7 @@ namespace VideoDownloader
 
         private void FetchVideoDetailsFromYoutube(string videoPageUrl)
         {
-            var v = string.Empty;
+            var videoId = string.Empty;
             if (videoPageUrl.IndexOf("youtu.be") >= 0)
             {
                 var responseObj = Common.FetchUrlResponseObject(videoPageUrl);
@@ -122,7 +122,7 @@ namespace VideoDownloader
             }
             if (videoPageUrl.IndexOf("youtube.com") >= 0)
             {
-                v = Common.GetValueFromQueryString(videoPageUrl, "v");
+                videoId = Common.GetValueFromQueryString(videoPageUrl, "v");
             }
         }
 
@@ -148,7 +148,7 @@ namespace VideoDownloader
                 string hotStarVideoId = Common.GetHotStarVootVideoIdFromUrl(videoPageUrl);
                 var videoM3U8urlFetchUrl = Common.GetHotStarCdnUrl(hotStarVideoId);
                 var videoM3U8urlFetchResponseString = Common.FetchUrlResponse(videoM3U8urlFetchUrl);
-                var v = string.Empty;
+                var videoM3U8Url = string.Empty;
                 HotstarVideoM3U8UrlJson videoM3U8urlFetchResponseJsonObject = null;
                 if (!string.IsNullOrEmpty(videoM3U8urlFetchResponseString))
                 {
@@ -158,7 +158,7 @@ namespace VideoDownloader
                         if (!string.IsNullOrEmpty(videoM3U8urlFetchResponseJsonObject.errorDescription) && videoM3U8urlFetchResponseJsonObject.errorDescription == "200"
                             && videoM3U8urlFetchResponseJsonObject.resultObj != null && !string.IsNullOrEmpty(videoM3U8urlFetchResponseJsonObject.resultObj.src))
                         {
-                            v = videoM3U8urlFetchResponseJsonObject.resultObj.src;
+                            videoM3U8Url = videoM3U8urlFetchResponseJsonObject.resultObj.src;
                         }
                     }
                     catch (Exception exception)
@@ -169,39 +169,39 @@ namespace VideoDownloader
 
                 var videoDetailsFetchUrl = Common.GetHotStarVideoDetailsUrl(hotStarVideoId);
                 var videoDetailsFetchResponseString = Common.FetchUrlResponse(videoDetailsFetchUrl);
-                HotstarVideoM3U8UrlJson videoDetailsFetchFetchResponseJsonObject = null;
+                HotstarVideoM3U8UrlJson videoDetailsFetchResponseJsonObject = null;
                 if (!string.IsNullOrEmpty(videoDetailsFetchResponseString))
                 {
                     try
                     {
-                        videoDetailsFetchFetchResponseJsonObject = JsonConvert.DeserializeObject<HotstarVideoM3U8UrlJson>(videoDetailsFetchResponseString);
-                        if (!string.IsNullOrEmpty(videoDetailsFetchFetchResponseJsonObject.resultCode)
-                            && videoDetailsFetchFetchResponseJsonObject.resultObj != null && videoDetailsFetchFetchResponseJsonObject.resultObj.contentInfo != null)
+                        videoDetailsFetchResponseJsonObject = JsonConvert.DeserializeObject<HotstarVideoM3U8UrlJson>(videoDetailsFetchResponseString);
+                        if (!string.IsNullOrEmpty(videoDetailsFetchResponseJsonObject.resultCode)
+                            && videoDetailsFetchResponseJsonObject.resultObj != null && videoDetailsFetchResponseJsonObject.resultObj.contentInfo != null)
                         {
-                            ShowVideoDetailsForHotstar(videoDetailsFetchFetchResponseJsonObject.resultObj.contentInfo);                            
+                            ShowVideoDetailsForHotstar(videoDetailsFetchResponseJsonObject.resultObj.contentInfo);                            
                         }
                     }
                     catch (Exception exception)
                     {
-                        videoDetailsFetchFetchResponseJsonObject = null;
+                        videoDetailsFetchResponseJsonObject = null;
                     }
                 }
 
-                if (String.IsNullOrEmpty(v))
+                if (String.IsNullOrEmpty(videoM3U8Url))
                 {
                     lblVideoErrorDetails.Text = "No matching plugin found.";
                     return;
                 }
-                var optionsUrl = Common.GetHdResolutionOptionsInUrl(v);
+                var optionsUrl = Common.GetHdResolutionOptionsInUrl(videoM3U8Url);
                 if (!String.IsNullOrEmpty(optionsUrl) && Common.IsValidUrl(optionsUrl))
-                    v = optionsUrl;
-                var resolutions = FetchVideoResolutions(v);
+                    videoM3U8Url = optionsUrl;
+                var resolutions = FetchVideoResolutions(videoM3U8Url);
                 if (resolutions == null || resolutions.Count <= 0)
                 {
                     lblVideoErrorDetails.Text = "No video resolution found.";
                     return;
                 }
-                lblHiddenVideoM3U8Url.Text = v;
+                lblHiddenVideoM3U8Url.Text = videoM3U8Url;
                 ShowVideoResolutionSelectionsForHotstar(resolutions);
             }
             catch (Exception exception)
@@ -306,24 +306,24 @@ namespace VideoDownloader
             {
                 var videoDetail = v.videoDetail;
                 var resolution = videoDetail.RESOLUTION;
-                var width = (videoDetail.HEIGHT);
-                var text = width + "p";
-                if (String.IsNullOrEmpty(width))
+                var height = videoDetail.HEIGHT;
+                var text = height + "p";
+                if (String.IsNullOrEmpty(height))
                 {
-                    width = "15";
-                    text = width + "k";
+                    height = "15";
+                    text = height + "k";
                 }
                 if (!String.IsNullOrEmpty(resolution))
                     text += "(" + resolution + ")";
 
                 var button = new RadioButton();
-                if (width == "720")
+                if (height == "720")
                 {
                     text = text + " - Recommended";
                     button.Checked = true;
                 }
                 button.Text = text;
-                button.Name = "rdbResolution" + width;
+                button.Name = "rdbResolution" + height;
                 button.Location = new Point(button.Location.X, 26 * v.index);
                 button.Visible = true;
                 button.AutoSize = true;
@@ -388,18 +388,18 @@ namespace VideoDownloader
             if (contentWithCookies == null || contentWithCookies.Count <= 0)
                 return null;
             var responseContent = contentWithCookies[0];
-            var responseCookeString = contentWithCookies[1];
+            var responseCookieString = contentWithCookies[1];
             if (String.IsNullOrEmpty(responseContent))
             {
                 contentWithCookies = Common.FetchUrlResponseWithCookies(m3u8Url);
                 if (contentWithCookies.Count <= 0)
                     return null;
                 responseContent = contentWithCookies[0];
-                responseCookeString = contentWithCookies[1];
+                responseCookieString = contentWithCookies[1];
             }
             CookieContainer responseCookieContainer = null;
-            if (!String.IsNullOrEmpty(responseCookeString))
-                responseCookieContainer = Common.GetRequiredCookies(responseCookeString, new List<string> { "hdntl", "_alid_" });
+            if (!String.IsNullOrEmpty(responseCookieString))
+                responseCookieContainer = Common.GetRequiredCookies(responseCookieString, new List<string> { "hdntl", "_alid_" });
             if (String.IsNullOrEmpty(responseContent))
                 return null;
             var lines = responseContent.Split(new[] { "\r\n", "\n" }, StringSplitOptions.None).ToList();
@@ -420,10 +420,10 @@ namespace VideoDownloader
                 var selectedResolutionRadioButton = pnlVideoResolutions.Controls.OfType<RadioButton>().FirstOrDefault(r => r.Checked);
                 if (selectedResolutionRadioButton == null)
                     return;
-                var bathFilePath = CreateAndGetBatchFileToDownload(selectedResolutionRadioButton);
+                var batchFilePath = CreateAndGetBatchFileToDownload(selectedResolutionRadioButton);
                 using (Process myProcess = new Process())
                 {
-                    myProcess.StartInfo.FileName = bathFilePath;
+                    myProcess.StartInfo.FileName = batchFilePath;
                     myProcess.StartInfo.WorkingDirectory = "";
                     myProcess.Start();
                 }
@@ -436,7 +436,7 @@ namespace VideoDownloader
 
         private string CreateAndGetBatchFileToDownload(RadioButton selectedResolution)
         {
-            var width = String.Empty;
+            var quality = String.Empty;
             var name = String.Empty;            
             var liveStreamerUrlValue = String.Empty;
             var m3u8Url = lblHiddenVideoM3U8Url.Text;
@@ -450,18 +450,18 @@ namespace VideoDownloader
             switch (selectedSite.ToLower().Trim())
             {
                 case "hotstar":
-                    width = selectedResolution.Text.Replace(" - Recommended", String.Empty).Split('(')[0];
-                    name = lblVideoContentDetails.Text.Trim().Replace(" ", String.Empty) + "-" + width;
-                    liveStreamerUrlValue = Common.GetLiveStreamerUrlForHotstar(m3u8Url, name + Common.mp4, width);
+                    quality = selectedResolution.Text.Replace(" - Recommended", String.Empty).Split('(')[0];
+                    name = lblVideoContentDetails.Text.Trim().Replace(" ", String.Empty) + "-" + quality;
+                    liveStreamerUrlValue = Common.GetLiveStreamerUrlForHotstar(m3u8Url, name + Common.mp4, quality);
                     break;
 
                 case "voot":
-                    var widthValue = selectedResolution.Name.Split(new char[] { '|' });
-                    width = widthValue[0];
-                    entryId = widthValue[1];
-                    flavorId = widthValue[2];
+                    var nameValues = selectedResolution.Name.Split(new char[] { '|' });
+                    quality = nameValues[0];
+                    entryId = nameValues[1];
+                    flavorId = nameValues[2];
                     m3u8Url = m3u8Url.Replace("@entryId", entryId).Replace("@flavorId", flavorId);
-                    name = lblVideoContentDetails.Text.Trim().Replace(" ", String.Empty) + "-" + width;
+                    name = lblVideoContentDetails.Text.Trim().Replace(" ", String.Empty) + "-" + quality;
                     liveStreamerUrlValue = Common.GetLiveStreamerUrlForVoot(m3u8Url, name + Common.mp4);
                     break;
 
@@ -487,8 +487,7 @@ namespace VideoDownloader
         private string GetSafeFilename(string fileName)
         {
             char[] invalidChars = Path.GetInvalidFileNameChars();
-            var f = new string(fileName.Where(x => !invalidChars.Contains(x)).ToArray());
-            return f;
+            return new string(fileName.Where(x => !invalidChars.Contains(x)).ToArray());
         }
 
         protected override void Dispose(bool disposing)

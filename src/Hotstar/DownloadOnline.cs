@@ -77,7 +77,6 @@ namespace VideoDownloader
         /// </summary>
         private byte[] FetchFileBytesWithCookies(string url, CookieContainer cookies = null)
         {
-            var returnStr = new List<string>();
             try
             {
 
@@ -179,12 +178,12 @@ namespace VideoDownloader
 
                 // First throws when no line starts with "http". The catch below turns that into
                 // null.
-                var firstContantSegmentsNode = videoResolutionsDetails.Select((v, i) => new { str = v, index = i })
+                var firstContentSegmentsNode = videoResolutionsDetails.Select((v, i) => new { str = v, index = i })
                     .First(s => s.str.StartsWith("http")).index;
 
                 // A URL on the first line has no tag line before it, so the pairing below can't
                 // apply.
-                if (firstContantSegmentsNode < 1) return null;
+                if (firstContentSegmentsNode < 1) return null;
                 var lstVideoContentSegments = new List<VideoDetails>();
                 var id = 0;
                 // The loop walks tag/URL pairs, starting at the tag just before the first URL and
@@ -192,7 +191,7 @@ namespace VideoDownloader
                 // #EXT-X-TARGETDURATION, #EXTINF, http1, #EXTINF, http2, #EXT-X-ENDLIST]: the
                 // first URL is at index 3, i runs 2 and 4 picking indexes 3 and 5, and the loop
                 // stops at i = 6 because Count - 1 = 6.
-                for (int i = firstContantSegmentsNode - 1; i < videoResolutionsDetails.Count - 1; i += 2)
+                for (int i = firstContentSegmentsNode - 1; i < videoResolutionsDetails.Count - 1; i += 2)
                 {
                     var video = new VideoDetails();
                     video.ID = ++id;
