@@ -75,9 +75,7 @@ Partial Public Class Form1
 
             Try
                 If aktifPlaylistVideolari.Count > 0 Then
-                    Dim ilkVideoId As VideoId = aktifPlaylistVideolari(0).Id
-                    Dim vidId As String = ilkVideoId.Value
-                    Dim thumbUrl As String = $"https://img.youtube.com/vi/{vidId}/hqdefault.jpg"
+                    Dim thumbUrl As String = $"https://img.youtube.com/vi/{aktifPlaylistVideolari(0).Id.Value}/hqdefault.jpg"
                     Await ResmiKirpVeDoldur(thumbUrl)
                 End If
             Catch
@@ -433,7 +431,7 @@ Partial Public Class Form1
         If metin.StartsWith("http", StringComparison.OrdinalIgnoreCase) Then txtUrl.Text = metin
     End Sub
 
-    ' ================== 1.7: YT-DLP VİDEO BİLGİSİ ==================
+    ' ================== YT-DLP VİDEO BİLGİSİ ==================
     Private Async Function YtDlpVideoBilgisiGetir(url As String) As Task
         playlistModu = False
         aktifManifest = Nothing
@@ -481,7 +479,6 @@ Partial Public Class Form1
 
                     Dim toplamSaniye As Double = 0
                     Dim durasyonEl As JsonElement
-                    durasyonEl = Nothing
                     ' A missing or non-numeric duration leaves 0, which shows as unknown and
                     ' leaves the end time untouched.
                     If kok.TryGetProperty("duration", durasyonEl) AndAlso durasyonEl.ValueKind = JsonValueKind.Number Then
@@ -561,18 +558,18 @@ Partial Public Class Form1
                                   ' early.
                                   Dim guvenliUrl As String = If(url, "").Replace("""", "%22")
                                   Dim argumanlar As String = $"-j --no-warnings --extractor-args ""youtube:player-client=android,ios"" ""{guvenliUrl}"""
-                                  Dim sonuc = ProcessCalistir("yt-dlp.exe", argumanlar, klasor:="", yt:=Nothing)
+                                  Dim sonuc = ProcessCalistir("yt-dlp.exe", argumanlar, klasor:="", takip:=Nothing)
                                   Return sonuc.Item1
                               End Function)
     End Function
 
     ''' <summary>
     ''' Runs a program without a window in klasor (the working folder when empty). Item1 is its
-    ''' standard output, Item2 its error output, Item3 its exit code. yt, when given, gets every
+    ''' standard output, Item2 its error output, Item3 its exit code. takip, when given, gets every
     ''' line of either output as it comes, so that a download can follow its progress. While a
     ''' download runs, cancelling it stops the program and throws OperationCanceledException.
     ''' </summary>
-    Private Function ProcessCalistir(dosya As String, argumanlar As String, klasor As String, yt As Action(Of String)) As Tuple(Of String, String, Integer)
+    Private Function ProcessCalistir(dosya As String, argumanlar As String, klasor As String, takip As Action(Of String)) As Tuple(Of String, String, Integer)
         Dim bilgi As New ProcessStartInfo(dosya, argumanlar) With {
             .UseShellExecute = False, .CreateNoWindow = True, .WorkingDirectory = klasor,
             .RedirectStandardOutput = True, .RedirectStandardError = True,
@@ -582,7 +579,7 @@ Partial Public Class Form1
             Sub(s, e)
                 If e.Data Is Nothing Then Return
                 hedef.AppendLine(e.Data)
-                yt?.Invoke(e.Data)
+                takip?.Invoke(e.Data)
             End Sub)
         Dim iptal = If(indirmeDevamEdiyorMu AndAlso iptalKumandasi IsNot Nothing, iptalKumandasi.Token, Threading.CancellationToken.None)
         Using islem As New Process With {.StartInfo = bilgi}

@@ -56,9 +56,9 @@ Partial Public Class Form1
             Me.Text = "Hazırlanıyor..."
 
             Dim youtube As New YoutubeClient()
-            Dim adimDosyaAdi As String = DosyaAdiDuzelt(lblVideoAdi.Text)
+            Dim dosyaAdi As String = DosyaAdiDuzelt(lblVideoAdi.Text)
             Dim kanalAdi As String = lblYazar.Text.Replace("Kanal Adı: ", "")
-            Dim kayitYolu As String = KayitYoluSec(adimDosyaAdi)
+            Dim kayitYolu As String = KayitYoluSec(dosyaAdi)
             If kayitYolu Is Nothing Then
                 lblDurum.Text = "İptal edildi."
                 IslemiSifirla()
@@ -103,12 +103,12 @@ Partial Public Class Form1
                     enIyiSes
                 }
 
-                Dim sesAyarligarMi As Boolean = chkSessiz.Checked OrElse numSesSeviyesi.Value <> 100
+                Dim sesAyarlarMi As Boolean = chkSessiz.Checked OrElse numSesSeviyesi.Value <> 100
                 Dim altyaziAyarlarMi As Boolean = (chkAltyazi.Checked AndAlso chkAltyaziGom.Checked) OrElse chkKes.Checked
                 ' Any later processing needs an intermediate file, because the final path is
                 ' produced by the FFmpeg step. For example, "Klip.mp4" is first downloaded as
                 ' "Klip_temp.mp4".
-                Dim tempDosyaKullanilacakMi As Boolean = altyaziAyarlarMi OrElse sesAyarligarMi
+                Dim tempDosyaKullanilacakMi As Boolean = altyaziAyarlarMi OrElse sesAyarlarMi
 
                 Dim tempDosyaYolu As String = indirilenDosyaYolu
                 If tempDosyaKullanilacakMi Then tempDosyaYolu = Path.ChangeExtension(indirilenDosyaYolu, Nothing) & "_temp.mp4"
@@ -207,11 +207,11 @@ Partial Public Class Form1
                 Dim kapakResmi = videoVer.Thumbnails.GetWithHighestResolution()
 
                 If kapakResmi IsNot Nothing Then
-                    Await Mp3Etiketle(indirilenDosyaYolu, adimDosyaAdi, kanalAdi, kapakResmi.Url)
+                    Await Mp3Etiketle(indirilenDosyaYolu, dosyaAdi, kanalAdi, kapakResmi.Url)
                 End If
             End If
 
-            GecmiseYaz(adimDosyaAdi)
+            GecmiseYaz(dosyaAdi)
             IslemTamamlandi()
 
         Catch ex As OperationCanceledException
@@ -237,30 +237,30 @@ Partial Public Class Form1
         btnTemizle.Enabled = False
     End Sub
 
-    Private Function DosyaAdiDuzelt(adimDosyaAdi As String) As String
+    Private Function DosyaAdiDuzelt(dosyaAdi As String) As String
         Dim yasakliKarakterler As Char() = Path.GetInvalidFileNameChars()
         For Each karakter As Char In yasakliKarakterler
-            adimDosyaAdi = adimDosyaAdi.Replace(karakter, "_"c)
+            dosyaAdi = dosyaAdi.Replace(karakter, "_"c)
         Next
 
         ' Invalid filename characters become "_" and the name is capped at 100 characters, so
         ' "a/b" becomes "a_b".
-        If adimDosyaAdi.Length > 100 Then adimDosyaAdi = adimDosyaAdi.Substring(0, 100)
-        Return adimDosyaAdi
+        If dosyaAdi.Length > 100 Then dosyaAdi = dosyaAdi.Substring(0, 100)
+        Return dosyaAdi
     End Function
 
     ''' <summary>
     ''' Where a download is saved: on the Desktop without asking when chkOtoKayit is set, else where
     ''' the save dialog says; Nothing when the dialog is cancelled.
     ''' </summary>
-    Private Function KayitYoluSec(adimDosyaAdi As String) As String
+    Private Function KayitYoluSec(dosyaAdi As String) As String
         If chkOtoKayit.Checked Then
             Dim indirilenler As String = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
             Dim uzanti As String = If(rbMp4.Checked, ".mp4", ".mp3")
-            Return Path.Combine(indirilenler, adimDosyaAdi & uzanti)
+            Return Path.Combine(indirilenler, dosyaAdi & uzanti)
         End If
         Dim kaydetPenceresi As New SaveFileDialog()
-        kaydetPenceresi.FileName = adimDosyaAdi
+        kaydetPenceresi.FileName = dosyaAdi
 
         If rbMp4.Checked Then
             kaydetPenceresi.Filter = "Video File|*.mp4"
@@ -290,14 +290,14 @@ Partial Public Class Form1
     End Function
 
     ''' <summary>Adds the download of indirilenDosyaYolu to the history in gecmis.txt.</summary>
-    Private Sub GecmiseYaz(adimDosyaAdi As String)
+    Private Sub GecmiseYaz(dosyaAdi As String)
         ' Errors while writing the history are ignored so they cannot turn a finished download
         ' into a failure.
         Try
             Dim zaman As String = DateTime.Now.ToString("dd.MM.yyyy HH:mm")
             ' Each history line has the form "dd.MM.yyyy HH:mm|name|path". The relative file
             ' name resolves against the current working directory.
-            Dim kayit As String = $"{zaman}|{adimDosyaAdi}|{indirilenDosyaYolu}{Environment.NewLine}"
+            Dim kayit As String = $"{zaman}|{dosyaAdi}|{indirilenDosyaYolu}{Environment.NewLine}"
             File.AppendAllText("gecmis.txt", kayit, System.Text.Encoding.UTF8)
         Catch
         End Try
@@ -374,19 +374,19 @@ Partial Public Class Form1
                 Dim video = videolar(sira)
                 Dim oncekiler As Integer = sira
                 Dim prog As New Progress(Of Double)(Sub(oran) IndirmeIlerlemesiGuncelle((oncekiler + oran) / videolar.Count))
-                Dim adimDosyaAdi As String = DosyaAdiDuzelt(video.Title)
+                Dim dosyaAdi As String = DosyaAdiDuzelt(video.Title)
                 lblAltyaziDurum.Text = $"{sira + 1}/{videolar.Count}: {video.Title}"
                 Dim manifest = Await youtube.Videos.Streams.GetManifestAsync(video.Id, iptalKumandasi.Token)
                 Dim enIyiSes = manifest.GetAudioOnlyStreams().GetWithHighestBitrate()
                 If rbMp4.Checked Then
-                    indirilenDosyaYolu = Path.Combine(klasor, adimDosyaAdi & ".mp4")
+                    indirilenDosyaYolu = Path.Combine(klasor, dosyaAdi & ".mp4")
                     Dim uyumluVideo = UyumluVideoBul(manifest, CInt(cmbKalite.SelectedItem.ToString().Replace("p", "")))
                     If uyumluVideo Is Nothing Then Throw New Exception("Seçtiğiniz kalite mevcut değil.")
                     Await youtube.Videos.DownloadAsync(New List(Of IStreamInfo) From {uyumluVideo, enIyiSes},
                                                        New ConversionRequestBuilder(indirilenDosyaYolu).Build(), prog, iptalKumandasi.Token)
                 Else
-                    indirilenDosyaYolu = Path.Combine(klasor, adimDosyaAdi & ".mp3")
-                    Dim sesDosyaYolu As String = Path.Combine(klasor, adimDosyaAdi & "_temp." & enIyiSes.Container.Name)
+                    indirilenDosyaYolu = Path.Combine(klasor, dosyaAdi & ".mp3")
+                    Dim sesDosyaYolu As String = Path.Combine(klasor, dosyaAdi & "_temp." & enIyiSes.Container.Name)
                     Await youtube.Videos.Streams.DownloadAsync(enIyiSes, sesDosyaYolu, prog, iptalKumandasi.Token)
                     prgAltyazi.Visible = True
                     Await FfmpegSesDonustur(sesDosyaYolu, indirilenDosyaYolu)
@@ -394,7 +394,7 @@ Partial Public Class Form1
                     File.Delete(sesDosyaYolu)
                     Await Mp3Etiketle(indirilenDosyaYolu, video.Title, video.Author.ChannelTitle, video.Thumbnails.GetWithHighestResolution().Url)
                 End If
-                GecmiseYaz(adimDosyaAdi)
+                GecmiseYaz(dosyaAdi)
             Next
             IslemTamamlandi()
         Catch ex As OperationCanceledException
